@@ -1,0 +1,18 @@
+using Xclna.Xna.Animation;
+using Microsoft.Xna.Framework.Graphics;
+using Microsoft.Xna.Framework;
+using Microsoft.Xna.Framework.Content;
+using Bash.Physics;
+using Xclna.Xna.Animation.Utilities;
+using Bash.Utils;
+
+namespace Bash.Bosses
+{
+    public enum OilRigBossAttack
+    {
+        /// <summary>
+        /// The kinds of attack the oil rig boss uses.
+        /// </summary>
+        MINIGUN, CANON
+    }
+}

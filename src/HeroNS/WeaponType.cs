@@ -1,0 +1,7 @@
+namespace Bash.HeroNS
+{
+    /// <summary>
+    /// NONE stands for no weapon.
+    /// </summary>
+    public enum WeaponType { BIOBUBBLER, FROSTER, INFLAMINATOR, PULSATOR, NONE }
+}

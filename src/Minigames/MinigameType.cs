@@ -1,0 +1,7 @@
+namespace Bash.Minigames
+{
+    /// <summary>
+    /// De typen minigames
+    /// </summary>
+    public enum MinigameType { ELECTRIFY }
+}

@@ -1,0 +1,9 @@
+namespace Bash.Particles
+{
+    public class Particle
+    {
+        public Particle()
+        {
+        }
+    }
+}
