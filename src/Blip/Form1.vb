@@ -375,8 +375,8 @@ Namespace Blip
 				currentNumberLayout(intendedPosition(0), intendedPosition(1)) = 1 Then
 				' Marks that a move is pending, so playGameLogic applies it before rescoring.
 				intendedPositionChange = True
-				playGame()
 				alternatePlayers()
+				playGame()
 			End If
 		End Sub
 

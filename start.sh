@@ -1,0 +1,15 @@
+#!/usr/bin/env bash
+# Builds and starts one of the two games under Mono: "bash start.sh blip" or "bash start.sh game".
+# Without a display it runs under xvfb-run.
+set -eu
+cd "$(dirname "$0")"
+if [ -z "${DISPLAY:-}" ]; then
+    exec xvfb-run -a bash "$0" "$@"
+fi
+export MONO_IOMAP=all
+case "${1:-}" in
+    blip) project=src/App.vbproj; exe=src/bin/App/Debug/net48/App.exe ;;
+    *) echo "usage: bash start.sh blip" >&2; exit 2 ;;
+esac
+dotnet build "$project" -nologo -v q
+exec mono "$exe"

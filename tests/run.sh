@@ -1,0 +1,32 @@
+#!/usr/bin/env bash
+# Builds every project and runs every test assembly under Mono, then prints "N passed, N failed".
+# Windows Forms needs a display: without one, this script runs itself again under xvfb-run.
+set -u
+cd "$(dirname "$0")/.."
+if [ -z "${DISPLAY:-}" ]; then
+    exec xvfb-run -a bash "$0" "$@"
+fi
+export MONO_IOMAP=all
+projects="tests/Blip.Tests/Blip.Tests.vbproj"
+for p in $projects; do
+    dotnet build "$p" -nologo -v q || { echo "0 passed, 1 failed"; exit 1; }
+done
+packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
+runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+status=0
+rm -rf TestResults && mkdir -p TestResults
+for p in $projects; do
+    name=$(basename "$p" | sed 's/\.[a-z]*proj$//')
+    dll=$(dirname "$p")/bin/Debug/net48/$name.dll
+    mono "$runner" "$dll" -noappdomain -xml "TestResults/$name.xml" || status=1
+done
+python3 - TestResults/*.xml <<'PY' || status=1
+import sys, xml.etree.ElementTree as ET
+passed = failed = 0
+for f in sys.argv[1:]:
+    for a in ET.parse(f).getroot().iter("assembly"):
+        passed += int(a.get("passed", 0)); failed += int(a.get("failed", 0)) + int(a.get("errors", 0))
+print(f"{passed} passed, {failed} failed")
+sys.exit(1 if failed or not passed else 0)
+PY
+exit $status
