@@ -9,7 +9,8 @@ fi
 export MONO_IOMAP=all
 case "${1:-}" in
     blip) project=src/App.vbproj; exe=src/bin/App/Debug/net48/App.exe ;;
-    *) echo "usage: bash start.sh blip" >&2; exit 2 ;;
+    game) project=src/Game.csproj; exe=src/bin/Game/Debug/net48/Game.exe ;;
+    *) echo "usage: bash start.sh blip|game" >&2; exit 2 ;;
 esac
 dotnet build "$project" -nologo -v q
 exec mono "$exe"

@@ -1,4 +1,3 @@
-using Bash.StateManager;
 using Bash.Utils;
 using Microsoft.Xna.Framework;
 using Microsoft.Xna.Framework.Audio;

@@ -7,7 +7,7 @@ if [ -z "${DISPLAY:-}" ]; then
     exec xvfb-run -a bash "$0" "$@"
 fi
 export MONO_IOMAP=all
-projects="tests/Blip.Tests/Blip.Tests.vbproj"
+projects="tests/Blip.Tests/Blip.Tests.vbproj tests/Game.Tests/Game.Tests.csproj"
 for p in $projects; do
     dotnet build "$p" -nologo -v q || { echo "0 passed, 1 failed"; exit 1; }
 done
@@ -18,7 +18,7 @@ rm -rf TestResults && mkdir -p TestResults
 for p in $projects; do
     name=$(basename "$p" | sed 's/\.[a-z]*proj$//')
     dll=$(dirname "$p")/bin/Debug/net48/$name.dll
-    mono "$runner" "$dll" -noappdomain -xml "TestResults/$name.xml" || status=1
+    mono "$runner" "$dll" -noshadow -xml "TestResults/$name.xml" || status=1
 done
 python3 - TestResults/*.xml <<'PY' || status=1
 import sys, xml.etree.ElementTree as ET

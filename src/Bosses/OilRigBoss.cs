@@ -10,12 +10,6 @@ using Microsoft.Xna.Framework.Graphics;
 
 namespace Bash.Bosses
 {
-	public enum OilRigBossAttack
-	{
-		MINIGUN,
-		CANON
-	}
-	
     /// <summary>
     /// Alternates between cannon and minigun attacks, chaining one-shot animation controllers
     /// through their AnimationEnded handlers so that each clip starts the next.

@@ -4,14 +4,9 @@ using Microsoft.Xna.Framework.Content;
 using Microsoft.Xna.Framework.GamerServices;
 using Microsoft.Xna.Framework.Graphics;
 using Microsoft.Xna.Framework.Input;
-using Microsoft.Xna.Framework.Media;
 using Bash.HeroNS;
 using Bash.GameObjects;
-using Bash.Collision;
 using Bash.Utils;
-using Bash.Segments;
-using Bash.Enemy;
-using Bash.GameObjects.Items;
 
 namespace Bash.Bullets
 {

@@ -98,7 +98,7 @@ namespace Bash.CameraNS
                 m_Position += (m_DestPosition - m_Position) / 10f * (gameTime.ElapsedGameTime.Milliseconds / 15f);
                 m_Lookat += (m_DestLookat - m_Lookat) / 10f * (gameTime.ElapsedGameTime.Milliseconds / 15f);
             }
-            else if (m_CameraMovement==CameraMovement.INSTANT)
+            else if (m_CameraMovement==CameraMovement.FOLLOW)
             {
                 // instant
                 m_Position = m_DestPosition;

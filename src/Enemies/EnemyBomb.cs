@@ -2,13 +2,9 @@ using System;
 using System.Linq;
 using Microsoft.Xna.Framework;
 using Microsoft.Xna.Framework.Graphics;
-using Xclna.Xna.Animation.Content;
 using Xclna.Xna.Animation;
 using Bash.Bullets;
-using Bash.Sounds;
 using Bash.Utils;
-using Xclna.Xna.Animation.Deserialization.Block;
-using Bash.Collision;
 
 namespace Bash.Enemies
 {
@@ -54,7 +50,7 @@ namespace Bash.Enemies
             m_Bullet = new BulletBomb();
             // A single bomb is kept only to be drawn on the body and in the hand; the bombs
             // actually fired come from GetNewBullet.
-            m_Bullet.Init(this.Position, Vector3.Zero, this);
+            m_Bullet.Init(this.Position, Vector3.Zero, this, null);
 
             Health = 60;
             MaxHealth = 60;

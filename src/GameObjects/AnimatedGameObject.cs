@@ -5,7 +5,6 @@ using Microsoft.Xna.Framework.Graphics;
 using Microsoft.Xna.Framework.Content;
 
 using Xclna.Xna.Animation;
-using Xclna.Xna.Animation.Content;
 
 using Bash.CameraNS;
 using Bash.Utils;

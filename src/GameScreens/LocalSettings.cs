@@ -2,8 +2,6 @@ using Xclna.Xna.Animation;
 using Microsoft.Xna.Framework.Graphics;
 using Microsoft.Xna.Framework;
 using Microsoft.Xna.Framework.Content;
-using Bash.Physics;
-using Xclna.Xna.Animation.Utilities;
 using Bash.Utils;
 using Microsoft.Xna.Framework.Input;
 

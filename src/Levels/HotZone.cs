@@ -5,7 +5,6 @@ using Microsoft.Xna.Framework.Content;
 using Microsoft.Xna.Framework.Input;
 using Microsoft.Xna.Framework.GamerServices;
 using Bash.Utils;
-using Bash.Interfaces;
 using Bash.GameObjects;
 using System.Timers;
 

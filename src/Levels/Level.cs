@@ -6,12 +6,8 @@ using Microsoft.Xna.Framework.Graphics;
 
 using Bash.Utils;
 using Bash.GameObjects;
-using Bash.BaseObject;
-using Bash.LightingNS;
-using Bash.PickupItems;
 using Bash.Managers;
 using Bash.Enemies;
-using Bash.Weapon;
 using Bash.HUDNS;
 using Bash.HeroNS;
 using Bash.Levels;

@@ -12,7 +12,6 @@ using Bash.Managers;
 using Bash.HeroNS;
 using Bash.Minigames;
 using Bash.Pickups;
-using Bash.SplashScreens;
 using Bash.CameraNS;
 using Bash.GameObjects;
 using Bash.HUDNS;

@@ -5,7 +5,6 @@ using Bash.HeroNS;
 using Xclna.Xna.Animation;
 using Bash.Utils;
 using Microsoft.Xna.Framework.Graphics;
-using Bash.Fonts;
 using Bash.Enemies;
 
 namespace Bash.Levels

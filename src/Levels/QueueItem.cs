@@ -6,7 +6,6 @@ using Microsoft.Xna.Framework.Graphics;
 using Microsoft.Xna.Framework.Content;
 using Microsoft.Xna.Framework.GamerServices;
 
-using Bash.Interfaces;
 using Bash.GameObjects;
 using System.Timers;
 

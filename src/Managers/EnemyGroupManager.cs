@@ -159,7 +159,7 @@ namespace Bash.Managers
         /// <summary>
         /// True when any given group is still managed; false for an empty array.
         /// </summary>
-        public static bool ContaintsOneOff(EnemyGroup[] enemyGroups)
+        public static bool ContaintsOneOff(params EnemyGroup[] enemyGroups)
         {
             foreach (var enemyGroup in enemyGroups)
             {

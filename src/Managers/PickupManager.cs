@@ -6,7 +6,6 @@ using Bash.Pickups;
 using Microsoft.Xna.Framework;
 using Microsoft.Xna.Framework.Graphics;
 using Bash.Utils;
-using Bash.Geometry;
 
 namespace Bash.Managers
 {

@@ -197,12 +197,12 @@ namespace Bash.Utils
         /// Assigns the controllers to the leg bones only; arm bones keep whatever they had until
         /// AnimateArms is called.
         /// </summary>
-        public void AnimateLegs(IAnimationController controller, IAnimationController blendController, float blendFactor)
+        public void AnimateLegs(IAnimationController controller, IAnimationController blendController = null, float blendFactor = 0)
         {
             AnimationHelper.AnimateBonePoses(m_LegBonePoses, controller, blendController, blendFactor);
         }
 
-        public void AnimateArms(IAnimationController controller, IAnimationController blendController, float blendFactor)
+        public void AnimateArms(IAnimationController controller, IAnimationController blendController = null, float blendFactor = 0)
         {
             AnimationHelper.AnimateBonePoses(m_ArmBonePoses, controller, blendController, blendFactor);
         }
@@ -211,7 +211,7 @@ namespace Bash.Utils
         /// Drives every bone with the same controller pair, for when no upper/lower split is
         /// wanted.
         /// </summary>
-        public void AnimateTotal(IAnimationController controller, IAnimationController blendController, float blendFactor)
+        public void AnimateTotal(IAnimationController controller, IAnimationController blendController = null, float blendFactor = 0)
         {
             AnimationHelper.AnimateBonePoses(m_TotalBonePoses, controller, blendController, blendFactor);
         }
@@ -223,7 +223,7 @@ namespace Bash.Utils
         /// Puts every bone on one controller and clears the blend controller so no earlier blend is
         /// left active.
         /// </summary>
-        public static void RunController(ModelAnimator animator, IAnimationController controller)
+        public static void RunController(this ModelAnimator animator, IAnimationController controller)
         {
             foreach (BonePose bonePose in animator.BonePoses)
             {
