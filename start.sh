@@ -13,4 +13,6 @@ case "${1:-}" in
     *) echo "usage: bash start.sh blip|game" >&2; exit 2 ;;
 esac
 dotnet build "$project" -nologo -v q
-exec mono "$exe"
+# The game opens its sound and video by paths relative to the folder it runs in.
+cd "$(dirname "$exe")"
+exec mono "$(basename "$exe")"

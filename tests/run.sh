@@ -18,7 +18,25 @@ rm -rf TestResults && mkdir -p TestResults
 for p in $projects; do
     name=$(basename "$p" | sed 's/\.[a-z]*proj$//')
     dll=$(dirname "$p")/bin/Debug/net48/$name.dll
-    mono "$runner" "$dll" -noshadow -xml "TestResults/$name.xml" || status=1
+    if [ "$name" = Game.Tests ]; then
+        # The game keeps its state in statics and starts once a process, as a program does, so
+        # each of its tests runs in a process of its own.
+        for test in $(python3 - "$(dirname "$p")" <<'PY'
+import re, sys, glob
+for f in sorted(glob.glob(sys.argv[1] + "/*.cs")):
+    text = open(f).read()
+    cls = re.search(r"namespace ([\w.]+)", text), re.findall(r"public class (\w+)", text)
+    for c in cls[1]:
+        body = text[text.index("public class " + c):]
+        for m in re.findall(r"\[(?:Fact|Theory)[^\]]*\]\s*(?:\[[^\]]*\]\s*)*public void (\w+)", body):
+            print(cls[0].group(1) + "." + c + "." + m)
+PY
+); do
+            mono "$runner" "$dll" -noshadow -method "$test" -xml "TestResults/$test.xml" || status=1
+        done
+    else
+        mono "$runner" "$dll" -noshadow -xml "TestResults/$name.xml" || status=1
+    fi
 done
 python3 - TestResults/*.xml <<'PY' || status=1
 import sys, xml.etree.ElementTree as ET

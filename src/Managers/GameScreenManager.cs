@@ -277,9 +277,9 @@ namespace Bash.Managers
 					PREVIOUS_MOUSE_STATE = Mouse.GetState();
 					return;
 				}
-				// Only the start screen advances by itself when done. Other screens wait for
-				// input.
-				if(m_CurrentGameScreen.GetScreenType() == GAMESCREENTYPE.START && 
+				// Only the intro advances by itself when done, once its video has ended. Other
+				// screens wait for input.
+				if(m_CurrentGameScreen.GetScreenType() == GAMESCREENTYPE.INTRO && 
 				        m_CurrentGameScreen.IsDone())
 				{					
 					ShowScreen(m_CurrentGameScreen.GetNextScreen());
