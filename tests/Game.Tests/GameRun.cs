@@ -1,9 +1,12 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
 using Bash;
 using Bash.Managers;
 using Microsoft.Xna.Framework;
 using Microsoft.Xna.Framework.GamerServices;
+using Microsoft.Xna.Framework.Graphics;
+using Bash.Utils;
 using Microsoft.Xna.Framework.Input;
 using Xunit;
 
@@ -68,6 +71,28 @@ namespace Bash.Tests
         public void Frames(int count)
         {
             for (int i = 0; i < count; i++) Game.Tick();
+        }
+
+        /// <summary>The level's collision mesh as the content processor tags it: a floor at height
+        /// y from -100 to 100 on X and Z, and, with wallZ, a wall across Z = wallZ.</summary>
+        public static void Ground(float y, float? wallZ = null)
+        {
+            var vertices = new List<Vector3> {
+                new Vector3(-100, y, -100), new Vector3(100, y, -100), new Vector3(100, y, 100),
+                new Vector3(-100, y, -100), new Vector3(100, y, 100), new Vector3(-100, y, 100) };
+            if (wallZ.HasValue)
+            {
+                float z = wallZ.Value;
+                vertices.AddRange(new[] {
+                    new Vector3(-100, y, z), new Vector3(100, y, z), new Vector3(100, y + 10, z),
+                    new Vector3(-100, y, z), new Vector3(100, y + 10, z), new Vector3(-100, y + 10, z) });
+            }
+            var root = new ModelBone("Root", 0, null);
+            var mesh = new ModelMesh(root, new BoundingSphere(Vector3.Zero, 150), new ModelMeshPart[0]);
+            mesh.Tag = new Dictionary<string, object> {
+                { "BoundingBox", new BoundingBox(new Vector3(-100, y, -100), new Vector3(100, y + 10, 100)) },
+                { "Vertices", vertices.ToArray() } };
+            Physics.HitMesh.Model = new Model(new[] { root }, new[] { mesh });
         }
 
         /// <summary>Key down for one frame, then up for one frame.</summary>
