@@ -100,7 +100,7 @@ namespace Bash.GameScreens
 
         private int m_TimeSinceRefillPress;
         private bool m_AutoUpdateRepair;
-        private int m_AutoUpdateRate;
+        private int m_AutoUpdateRate = DAMAGE_UNIT_COST;
 
         /// <summary>
         /// Working copy of the hero's scrap. It is written back to HeroData only in Reset.

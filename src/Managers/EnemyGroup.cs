@@ -170,6 +170,7 @@ namespace Bash.Managers
                     {
                         enemy.IsAbleToProduceGhost = false;
                         enemy.Dying = true;
+                        enemyGhosts.Add(enemy.GetGhost());
                     }
                     
                     // Remove enemy

@@ -74,12 +74,12 @@ namespace Bash.Tests
         }
 
         /// <summary>The level's collision mesh as the content processor tags it: a floor at height
-        /// y from -100 to 100 on X and Z, and, with wallZ, a wall across Z = wallZ.</summary>
+        /// y from -1000 to 1000 on X and Z, and, with wallZ, a wall across Z = wallZ.</summary>
         public static void Ground(float y, float? wallZ = null)
         {
             var vertices = new List<Vector3> {
-                new Vector3(-100, y, -100), new Vector3(100, y, -100), new Vector3(100, y, 100),
-                new Vector3(-100, y, -100), new Vector3(100, y, 100), new Vector3(-100, y, 100) };
+                new Vector3(-1000, y, -1000), new Vector3(1000, y, -1000), new Vector3(1000, y, 1000),
+                new Vector3(-1000, y, -1000), new Vector3(1000, y, 1000), new Vector3(-1000, y, 1000) };
             if (wallZ.HasValue)
             {
                 float z = wallZ.Value;
@@ -90,9 +90,31 @@ namespace Bash.Tests
             var root = new ModelBone("Root", 0, null);
             var mesh = new ModelMesh(root, new BoundingSphere(Vector3.Zero, 150), new ModelMeshPart[0]);
             mesh.Tag = new Dictionary<string, object> {
-                { "BoundingBox", new BoundingBox(new Vector3(-100, y, -100), new Vector3(100, y + 10, 100)) },
+                { "BoundingBox", new BoundingBox(new Vector3(-1000, y, -1000), new Vector3(1000, y + 10, 1000)) },
                 { "Vertices", vertices.ToArray() } };
             Physics.HitMesh.Model = new Model(new[] { root }, new[] { mesh });
+        }
+
+        /// <summary>Gives an object of a blank model the box its mesh would give it: from its feet
+        /// up to the height, one unit wide.</summary>
+        public static void GiveHeight(Bash.GameObjects.GameObject obj, float height)
+        {
+            var box = (Vector3[])Field(obj, "AABB");
+            box[0] = new Vector3(-0.5f, 0, -0.5f);
+            box[7] = new Vector3(0.5f, height, 0.5f);
+        }
+
+        /// <summary>A private field of the game's, for what the game shows only on screen.</summary>
+        public static object Field(object owner, string name)
+        {
+            var flags = System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Public
+                | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Static;
+            for (Type type = owner as Type ?? owner.GetType(); type != null; type = type.BaseType)
+            {
+                var field = type.GetField(name, flags);
+                if (field != null) return field.GetValue(owner is Type ? null : owner);
+            }
+            throw new ArgumentException(name);
         }
 
         /// <summary>Key down for one frame, then up for one frame.</summary>

@@ -205,11 +205,7 @@ namespace Bash.Tests
         {
             using (var run = Play())
             {
-                // The blank hero model has no mesh; give him the box of his height, as his mesh would.
-                var box = (Vector3[])typeof(Bash.GameObjects.GameObject).GetField("AABB",
-                    System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(Main.GetHero());
-                box[0] = new Vector3(-0.5f, 0, -0.5f);
-                box[7] = new Vector3(0.5f, 2.27f, 0.5f);
+                GameRun.GiveHeight(Main.GetHero(), 2.27f);
                 foreach (float height in new[] { 0.3f, 1.2f, 2.0f })
                 {
                     var bullet = new BulletEnemyGun();

@@ -1,0 +1,221 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using Bash.Enemies;
+using Bash.HeroNS;
+using Bash.HUDNS;
+using Bash.Levels;
+using Bash.Managers;
+using Bash.Minigames;
+using Microsoft.Xna.Framework;
+using Microsoft.Xna.Framework.Input;
+using Xunit;
+
+namespace Bash.Tests
+{
+    /// <summary>The level as Main and OilRig run it, on a floor the test lays under the hero.</summary>
+    public class WorldTests
+    {
+        static GameRun PlayAt(Vector3 position)
+        {
+            var run = new GameRun();
+            run.StartNewGame();
+            GameRun.Ground(position.Y);
+            GameRun.GiveHeight(Main.GetHero(), 2.27f);
+            Main.GetHero().Reset(position);
+            run.Frames(2);
+            return run;
+        }
+
+        static T Rig<T>(string field)
+        {
+            return (T)GameRun.Field(Main.GetCurrentLevel(), field);
+        }
+
+        static void Face(Vector3 target)
+        {
+            Vector3 to = target - Main.GetHero().Position;
+            Main.GetHero().Rotation.Y = (float)Math.Atan2(-to.X, -to.Z);
+            Main.GetHero().CalcDirection();
+        }
+
+        /// <summary>Frames in which the hero's health is kept full, so the enemies' fire does not
+        /// end the test.</summary>
+        static void Unhurt(GameRun run, int frames)
+        {
+            for (int i = 0; i < frames; i++)
+            {
+                HeroData.HealthTorso = HeroData.HealthArms = HeroData.HealthLegs = HeroData.HealthHelmet = 100;
+                run.Frames(1);
+            }
+        }
+
+        [Fact]
+        public void EnemiesWakeInTheirZoneCloseInFireAndDieIntoACollectedGhost()
+        {
+            using (var run = PlayAt(new Vector3(-20, 0, -60)))
+            {
+                var group = Rig<EnemyGroup>("m_Eiland2BenedenGroep");
+                var enemies = (List<Enemy>)GameRun.Field(group, "m_Enemies");
+                enemies.ForEach(e => GameRun.GiveHeight(e, 2));
+                Assert.False(group.IsActive());
+
+                // The group's invisible zone.
+                Main.GetHero().Reset(new Vector3(-11, 0, -71));
+                run.Frames(2);
+                Assert.True(group.IsActive());
+
+                // They fire on the hero, then turn to him and roll up to about 15 units.
+                run.Frames(100);
+                Assert.True(HeroData.HealthTorso < 100, "torso " + HeroData.HealthTorso);
+                Main.GetHero().Reset(new Vector3(0, 0, -85));
+                Unhurt(run, 1200);
+                foreach (Enemy enemy in enemies)
+                {
+                    Assert.InRange(Vector3.Distance(enemy.Position, Main.GetHero().Position), 13.5f, 16.5f);
+                }
+
+                // Auto-aim takes a shot roughly towards the group to its nearest enemy.
+                Enemy target = enemies.OrderBy(e => Vector3.Distance(e.Position, Main.GetHero().Position)).First();
+                int health = enemies.Sum(e => e.Health);
+                Face(target.Position + new Vector3(2, 0, 0));
+                Mouse.SetState(512, 384, ButtonState.Pressed, 0);
+                run.Frames(1);
+                Mouse.SetState(512, 384, ButtonState.Released, 0);
+                run.Frames(60);
+                Assert.Equal(health - 10, enemies.Sum(e => e.Health));
+
+                // At 0 health one more hit starts its death; it drops scrap and leaves a ghost
+                // that flies to the hero and is collected for its points.
+                target.Health = 0;
+                int scrap = HeroData.ScrapAmount;
+                var ghosts = (List<Enemy>)GameRun.Field(typeof(EnemyGroupManager), "m_EnemyGhosts");
+                Face(target.Position);
+                Mouse.SetState(512, 384, ButtonState.Pressed, 0);
+                run.Frames(1);
+                Mouse.SetState(512, 384, ButtonState.Released, 0);
+                for (int i = 0; i < 60 && ghosts.Count == 0; i++) run.Frames(1);
+                Assert.True(target.Dying);
+                Assert.Single(ghosts);
+                Unhurt(run, 400);
+                Assert.DoesNotContain(target, enemies);
+                Assert.Empty(ghosts);
+                Assert.Equal(scrap + target.PointsWhenKilled, HeroData.ScrapAmount);
+            }
+        }
+
+        [Fact]
+        public void ActionKeyZonesOpenTheShopOrStartTheMinigameAndOthersActOnEntry()
+        {
+            // The first vendomatic.
+            using (var run = PlayAt(new Vector3(6.1f, 15.8f, -306.5f)))
+            {
+                run.Frames(5);
+                Assert.Equal(GAMESCREENTYPE.NONE, run.Screen);
+                Keyboard.SetKey(Keys.F, true);
+                run.Frames(3);
+                Keyboard.SetKey(Keys.F, false);
+                Assert.Equal(GAMESCREENTYPE.VENDOMATIC, run.Screen);
+                run.Type(Keys.Escape);
+                Assert.Equal(GAMESCREENTYPE.NONE, run.Screen);
+
+                // The elevator switch asks for the island's enemies first.
+                Main.GetHero().Reset(new Vector3(-3.8f, 15.8f, -146.6f));
+                GameRun.Ground(15.8f);
+                run.Frames(2);
+                GamePad.SetState(new GamePadState(Vector2.Zero, Vector2.Zero, 0, 0, Buttons.Y));
+                run.Frames(2);
+                GamePad.SetState(new GamePadState());
+                Assert.False(MinigameManager.IsGameLoaded());
+                Assert.True(HUD.HasInformaticMessages());
+
+                // The crane switch starts the minigame.
+                Main.GetHero().Reset(new Vector3(218.5f, 15.8f, -316.5f));
+                run.Frames(2);
+                Keyboard.SetKey(Keys.F, true);
+                run.Frames(2);
+                Keyboard.SetKey(Keys.F, false);
+                Assert.True(MinigameManager.IsGameLoaded());
+            }
+        }
+
+        [Fact]
+        public void GarageDoorZoneOpensItsDoorOnEntryOnce()
+        {
+            using (var run = PlayAt(new Vector3(210, 15.8f, -530)))
+            {
+                var zones = Rig<List<HotZone>>("m_HotZones");
+                int count = zones.Count;
+                int opened = 0;
+                Rig<Xclna.Xna.Animation.AnimationController>("m_GaragePoortenOpenFirstDoor").AnimationEnded += (s, e) => opened++;
+                Main.GetHero().Reset(new Vector3(210, 15.8f, -550));
+                run.Frames(3);
+                Assert.Equal(1, opened);
+                Assert.Equal(count - 1, zones.Count);
+                Main.GetHero().Reset(new Vector3(210, 15.8f, -530));
+                Main.GetHero().Reset(new Vector3(210, 15.8f, -550));
+                run.Frames(3);
+                Assert.Equal(1, opened);
+            }
+        }
+
+        [Fact]
+        public void ShopBuysUnitsRepairsFullyAndKeepsTheSpentScrap()
+        {
+            using (var run = PlayAt(new Vector3(6.1f, 15.8f, -306.5f)))
+            {
+                HeroData.ScrapAmount = 200;
+                HeroData.HealthHelmet = 50;
+                HeroData.HealthTorso = 95;
+                // Space held while the shop opens, then kept down: it buys on after half a second.
+                Keyboard.SetKey(Keys.Space, true);
+                Keyboard.SetKey(Keys.F, true);
+                run.Frames(3);
+                Keyboard.SetKey(Keys.F, false);
+                Assert.Equal(GAMESCREENTYPE.VENDOMATIC, run.Screen);
+                run.Frames(60);
+                Keyboard.SetKey(Keys.Space, false);
+                run.Frames(2);
+                Assert.InRange(HeroData.HealthHelmet, 51, 60);
+                float helmet = HeroData.HealthHelmet;
+
+                // One press buys one unit for 10 scrap.
+                run.Type(Keys.Space);
+                Assert.Equal(helmet + 1, HeroData.HealthHelmet);
+
+                // Right is the torso: Enter repairs it fully, 5 units for 50.
+                run.Type(Keys.Right, Keys.Enter);
+                Assert.Equal(100, HeroData.HealthTorso);
+
+                // Back on the helmet, a full repair costs more than is left and buys nothing.
+                run.Type(Keys.Left, Keys.Enter);
+                Assert.Equal(helmet + 1, HeroData.HealthHelmet);
+
+                run.Type(Keys.Escape);
+                Assert.Equal(GAMESCREENTYPE.NONE, run.Screen);
+                Assert.Equal(200 - 10 * (helmet + 1 - 50) - 50, HeroData.ScrapAmount);
+            }
+        }
+
+        [Fact]
+        public void SaveZoneStoresTheRespawnPointAndScrapOnce()
+        {
+            using (var run = PlayAt(new Vector3(-7, 15.8f, -260)))
+            {
+                HeroData.ScrapAmount = 70;
+                Main.GetHero().Reset(new Vector3(-7, 15.8f, -276));
+                HeroData.ScrapAmount = 70;
+                run.Frames(3);
+                Assert.Equal(new Vector3(-7.048f, 15.770f, -276.569f), Level.LastSavePosition);
+                Assert.Equal(70, HeroData.ScrapAmountAtLastSavePoint);
+                Assert.True(HUD.HasInformaticMessages());
+
+                HeroData.ScrapAmount = 90;
+                Main.GetHero().Reset(new Vector3(-7, 15.8f, -260));
+                Main.GetHero().Reset(new Vector3(-7, 15.8f, -276));
+                run.Frames(3);
+                Assert.Equal(70, HeroData.ScrapAmountAtLastSavePoint);
+            }
+        }
+    }
+}
