@@ -99,6 +99,8 @@ namespace Bash.Tests
                 Assert.Single(ghosts);
                 Unhurt(run, 400);
                 Assert.DoesNotContain(target, enemies);
+                var pickups = (System.Collections.IList)GameRun.Field(typeof(PickupManager), "m_Pickups");
+                Assert.Contains(pickups.Cast<Bash.Pickups.Pickup>(), p => p.GetPickupType() == Bash.Pickups.PickupType.SCRAP);
                 Assert.Empty(ghosts);
                 Assert.Equal(scrap + target.PointsWhenKilled, HeroData.ScrapAmount);
             }
@@ -215,6 +217,163 @@ namespace Bash.Tests
                 Main.GetHero().Reset(new Vector3(-7, 15.8f, -276));
                 run.Frames(3);
                 Assert.Equal(70, HeroData.ScrapAmountAtLastSavePoint);
+            }
+        }
+
+        /// <summary>Plays the running Electrify wave as a player would: each orb's own key, A, B,
+        /// X or Y, pressed once it is in the hot band; a wrong key every frame when told to.</summary>
+        static void PlayElectrify(GameRun run, bool wrongKeys)
+        {
+            var keys = new[] { Keys.A, Keys.B, Keys.X, Keys.Y };
+            for (int frame = 0; frame < 60 * 120 && MinigameManager.IsGameLoaded(); frame++)
+            {
+                var game = GameRun.Field(typeof(MinigameManager), "m_Minigame");
+                var orbs = (System.Collections.IList)GameRun.Field(GameRun.Field(game, "m_CurrentWave"), "m_ActiveOrbs");
+                Keys? press = null;
+                foreach (Bash.Minigames.ElectrifyNS.Orb orb in orbs)
+                {
+                    if (!orb.IsFading && !orb.PassedHotzone && Bash.Minigames.ElectrifyNS.Electrify.HOTZONE.Contains(orb.GetPosition()))
+                    {
+                        press = keys[(int)orb.GetOrbType()];
+                        if (wrongKeys) press = keys[((int)orb.GetOrbType() + 1) % 4];
+                        break;
+                    }
+                }
+                foreach (Keys key in keys) Keyboard.SetKey(key, false);
+                if (press.HasValue && frame % 2 == 0) Keyboard.SetKey(press.Value, true);
+                HeroData.HealthTorso = 100;
+                run.Frames(1);
+            }
+            foreach (Keys key in keys) Keyboard.SetKey(key, false);
+        }
+
+        [Fact]
+        public void ElevatorMinigameWonAfterTheIslandIsClearedThenItsCutsceneCanBeSkipped()
+        {
+            using (var run = PlayAt(new Vector3(-3.8f, 15.8f, -146.6f)))
+            {
+                // The three island-2 groups defeated.
+                var groups = (List<EnemyGroup>)GameRun.Field(typeof(EnemyGroupManager), "m_EnemyGroups");
+                groups.Remove(Rig<EnemyGroup>("m_Eiland2BenedenGroep"));
+                groups.Remove(Rig<EnemyGroup>("m_Eiland2BovenGroep"));
+                groups.Remove(Rig<EnemyGroup>("m_Eiland2BovenDakGroep"));
+                int scrap = HeroData.ScrapAmount;
+
+                Keyboard.SetKey(Keys.F, true);
+                run.Frames(2);
+                Keyboard.SetKey(Keys.F, false);
+                Assert.True(MinigameManager.IsGameLoaded());
+                // The start message holds the first orb until Space.
+                var wave = GameRun.Field(GameRun.Field(typeof(MinigameManager), "m_Minigame"), "m_CurrentWave");
+                var first = (Bash.Minigames.ElectrifyNS.Orb)((System.Collections.IList)GameRun.Field(wave, "m_ActiveOrbs"))[0];
+                run.Frames(120);
+                Assert.Equal(-10, first.GetPosition().Y);
+                run.Press(Keys.Space);
+
+                PlayElectrify(run, false);
+                Assert.False(MinigameManager.IsGameLoaded());
+                Assert.True(HeroData.ScrapAmount >= scrap + 300, "scrap " + HeroData.ScrapAmount);
+                Assert.DoesNotContain(Rig<HotZone>("m_ElevatorSwitch"), Rig<List<HotZone>>("m_HotZones"));
+
+                // Its cutscene: no control for the hero; Space skips once the bars are in.
+                var level = Main.GetCurrentLevel();
+                Assert.True(level.IsInCutSceneMode());
+                run.Press(Keys.Space);
+                Assert.True(level.IsInCutSceneMode());
+                while (level.BlackBordersHeight < Bash.Levels.Level.MAX_HEIGHT_BLACK_BORDERS) run.Frames(1);
+                Vector3 held = Main.GetHero().Position;
+                Keyboard.SetKey(Keys.Left, true);
+                run.Frames(3);
+                Keyboard.SetKey(Keys.Left, false);
+                Assert.Equal(held.X, Main.GetHero().Position.X, 3);
+                run.Press(Keys.Space);
+                run.Frames(30);
+                Assert.False(level.IsInCutSceneMode());
+                Assert.Equal(-275.9555f, Main.GetHero().Position.Z, 1);
+            }
+        }
+
+        [Fact]
+        public void CraneMinigameLostOnWrongKeysCanBeTriedAgain()
+        {
+            using (var run = PlayAt(new Vector3(218.5f, 15.8f, -316.5f)))
+            {
+                Keyboard.SetKey(Keys.F, true);
+                run.Frames(2);
+                Keyboard.SetKey(Keys.F, false);
+                Assert.True(MinigameManager.IsGameLoaded());
+                PlayElectrify(run, true);
+                Assert.False(MinigameManager.IsGameLoaded());
+                Assert.False(Main.GetCurrentLevel().IsInCutSceneMode());
+                Assert.Contains(Rig<HotZone>("m_KraanSwitch"), Rig<List<HotZone>>("m_HotZones"));
+
+                Keyboard.SetKey(Keys.F, true);
+                run.Frames(2);
+                Keyboard.SetKey(Keys.F, false);
+                Assert.True(MinigameManager.IsGameLoaded());
+            }
+        }
+
+        [Fact]
+        public void CraneArmCarriesTheHeroAndTheCameraFollows()
+        {
+            using (var run = PlayAt(new Vector3(60, 15.4f, -304.7f)))
+            {
+                Vector3 start = Main.GetHero().Position;
+                run.Frames(60);
+                Assert.Equal(Bash.CameraNS.CameraMovement.FOLLOW, Bash.CameraNS.Camera.CameraMovement);
+                Assert.True(Vector3.Distance(start, Main.GetHero().Position) > 5, "moved to " + Main.GetHero().Position);
+                Assert.Equal(15.4f, Main.GetHero().Position.Y, 1);
+                Assert.True(Vector3.Distance(Bash.CameraNS.Camera.Lookat, Main.GetHero().Position + new Vector3(0, 2.5f, 0)) < 1.5f);
+
+                // Off the arm the camera eases again.
+                Main.GetHero().Reset(new Vector3(60, 15.4f, -330));
+                run.Frames(2);
+                Assert.Equal(Bash.CameraNS.CameraMovement.EASE_OUT, Bash.CameraNS.Camera.CameraMovement);
+            }
+        }
+
+        [Fact]
+        public void BossIntroThenAlternatingAttacksThenDeathFinaleAndCredits()
+        {
+            using (var run = PlayAt(new Vector3(354, 11, -548)))
+            {
+                var level = Main.GetCurrentLevel();
+                var boss = (Bash.Bosses.OilRigBoss)level.Boss;
+                GameRun.GiveHeight(boss, 6);
+                Assert.True(level.IsInCutSceneMode());
+                for (int i = 0; i < 6000 && level.IsInCutSceneMode(); i++) run.Frames(1);
+                Assert.False(level.IsInCutSceneMode());
+                Assert.Equal(0, Vector3.Distance(new Vector3(470.17f, 1f, -448.683f), Level.LastSavePosition), 2);
+                GameRun.Ground(1);
+                Assert.True(boss.EnemyGroup.IsActive());
+
+                // Cannon shots, then minigun bursts, then the cannon again.
+                var modes = new List<Bash.Bosses.OilRigBossAttack> { boss.AttackMode };
+                for (int i = 0; i < 60 * 60 && modes.Count < 3; i++)
+                {
+                    Unhurt(run, 1);
+                    if (boss.AttackMode != modes.Last()) modes.Add(boss.AttackMode);
+                }
+                Assert.Equal(new[] { Bash.Bosses.OilRigBossAttack.CANON, Bash.Bosses.OilRigBossAttack.MINIGUN, Bash.Bosses.OilRigBossAttack.CANON }, modes.ToArray());
+
+                // Shots take its health down from 4000; at 0 one more hit starts its death.
+                for (int shot = 0; shot < 2; shot++)
+                {
+                    var bullet = new Bash.Bullets.BulletFroster();
+                    bullet.Init(boss.Position + new Vector3(0, 1, 0), Vector3.Zero, Main.GetHero(), null);
+                    Bash.Managers.BulletManager.Add(bullet);
+                    Unhurt(run, 2);
+                    if (shot == 0)
+                    {
+                        Assert.Equal(3990, boss.Health);
+                        boss.Health = 0;
+                    }
+                }
+                Assert.True(boss.Dying);
+                for (int i = 0; i < 60 * 60 && run.Screen != GAMESCREENTYPE.CREDITS; i++) Unhurt(run, 1);
+                Assert.True(level.IsFinished);
+                Assert.Equal(GAMESCREENTYPE.CREDITS, run.Screen);
             }
         }
     }
