@@ -13,13 +13,11 @@ namespace Xclna.Xna.Animation
 
     public class AnimationInfo
     {
-        public AnimationInfo(string name, long duration)
+        public AnimationInfo(long duration)
         {
-            Name = name;
             Duration = duration;
         }
 
-        public string Name { get; private set; }
         public long Duration { get; private set; }
     }
 
@@ -31,13 +29,13 @@ namespace Xclna.Xna.Animation
             get
             {
                 AnimationInfo info;
-                return TryGetValue(name, out info) ? info : new AnimationInfo(name, 0);
+                return TryGetValue(name, out info) ? info : new AnimationInfo(0);
             }
         }
 
         public AnimationInfo this[int index]
         {
-            get { return index < Count ? Values[index] : new AnimationInfo("", 0); }
+            get { return index < Count ? Values[index] : new AnimationInfo(0); }
         }
     }
 

@@ -23,30 +23,18 @@ namespace Microsoft.Xna.Framework.Audio
         public SoundBank(AudioEngine audioEngine, string filename) { File.ReadAllBytes(filename); }
 
         /// <summary>A new cue each call.</summary>
-        public Cue GetCue(string name) { return new Cue(name); }
+        public Cue GetCue(string name) { return new Cue(); }
 
         public void PlayCue(string name) { GetCue(name).Play(); }
     }
 
     public class Cue
     {
-        public Cue(string name)
-        {
-            Name = name;
-            IsPrepared = true;
-        }
-
-        public string Name { get; private set; }
-        public bool IsPrepared { get; private set; }
         public bool IsPlaying { get; private set; }
         public bool IsPaused { get; private set; }
         public bool IsStopped { get; private set; }
 
-        public void Play()
-        {
-            IsPlaying = true;
-            IsPrepared = false;
-        }
+        public void Play() { IsPlaying = true; }
 
         public void Pause()
         {

@@ -34,7 +34,6 @@ namespace Microsoft.Xna.Framework
         public Game Game { get; private set; }
         public bool Enabled { get; set; }
 
-        public virtual void Initialize() { }
         public virtual void Update(GameTime gameTime) { }
 
         public void Dispose()
@@ -137,7 +136,6 @@ namespace Microsoft.Xna.Framework
 
         protected virtual void Initialize()
         {
-            foreach (GameComponent component in m_Components.ToArray()) component.Initialize();
             LoadContent();
         }
 
@@ -183,10 +181,10 @@ namespace Microsoft.Xna.Framework
             KeyPreview = true;
             Mouse.Window = this;
             StartPosition = Forms.FormStartPosition.CenterScreen;
-            Resize();
+            FitToBackBuffer();
         }
 
-        public new void Resize()
+        public void FitToBackBuffer()
         {
             GraphicsDeviceManager graphics = m_Game.m_GraphicsManager;
             if (graphics == null) return;
@@ -299,13 +297,13 @@ namespace Microsoft.Xna.Framework
             GraphicsDevice.PresentationParameters.BackBufferWidth = PreferredBackBufferWidth;
             GraphicsDevice.PresentationParameters.BackBufferHeight = PreferredBackBufferHeight;
             GraphicsDevice.Viewport = new Viewport { Width = PreferredBackBufferWidth, Height = PreferredBackBufferHeight, MaxDepth = 1 };
-            if (m_Game.m_Form != null) m_Game.m_Form.Resize();
+            if (m_Game.m_Form != null) m_Game.m_Form.FitToBackBuffer();
         }
 
         public void ToggleFullScreen()
         {
             IsFullScreen = !IsFullScreen;
-            if (m_Game.m_Form != null) m_Game.m_Form.Resize();
+            if (m_Game.m_Form != null) m_Game.m_Form.FitToBackBuffer();
         }
     }
 }

@@ -25,13 +25,12 @@ namespace Microsoft.Xna.Framework.Graphics
 
     public struct Color
     {
-        public Color(byte r, byte g, byte b, byte a) : this() { R = r; G = g; B = b; A = a; }
+        public Color(byte r, byte g, byte b, byte a) : this() { R = r; G = g; B = b; }
         public Color(byte r, byte g, byte b) : this(r, g, b, 255) { }
 
         public byte R { get; private set; }
         public byte G { get; private set; }
         public byte B { get; private set; }
-        public byte A { get; private set; }
 
         public static Color Black { get { return new Color(0, 0, 0); } }
         public static Color Red { get { return new Color(255, 0, 0); } }
@@ -262,14 +261,12 @@ namespace Microsoft.Xna.Framework.Graphics
 
     public class EffectParameter
     {
-        public object Value { get; private set; }
-
-        public void SetValue(float value) { Value = value; }
-        public void SetValue(int value) { Value = value; }
-        public void SetValue(Matrix value) { Value = value; }
-        public void SetValue(Texture value) { Value = value; }
-        public void SetValue(Vector3 value) { Value = value; }
-        public void SetValue(Vector4 value) { Value = value; }
+        public void SetValue(float value) { }
+        public void SetValue(int value) { }
+        public void SetValue(Matrix value) { }
+        public void SetValue(Texture value) { }
+        public void SetValue(Vector3 value) { }
+        public void SetValue(Vector4 value) { }
     }
 
     /// <summary>Answers any name, keeping one parameter a name.</summary>

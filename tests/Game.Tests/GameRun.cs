@@ -117,6 +117,15 @@ namespace Bash.Tests
             throw new ArgumentException(name);
         }
 
+        /// <summary>Pad buttons down for one frame, then released.</summary>
+        public void PressPad(Buttons button)
+        {
+            GamePad.SetState(new GamePadState(Vector2.Zero, Vector2.Zero, 0, 0, button));
+            Game.Tick();
+            GamePad.SetState(new GamePadState());
+            Game.Tick();
+        }
+
         /// <summary>Key down for one frame, then up for one frame.</summary>
         public void Press(Keys key)
         {

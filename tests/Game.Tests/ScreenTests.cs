@@ -30,10 +30,7 @@ namespace Bash.Tests
         {
             using (var run = new GameRun())
             {
-                GamePad.SetState(new GamePadState(Vector2.Zero, Vector2.Zero, 0, 0, Buttons.A));
-                run.Frames(1);
-                GamePad.SetState(new GamePadState());
-                run.Frames(1);
+                run.PressPad(Buttons.A);
                 Assert.Equal(GAMESCREENTYPE.START, run.Screen);
             }
         }
@@ -110,10 +107,8 @@ namespace Bash.Tests
                 // Pad Back opens it from play; No goes back to play.
                 run.Type(Keys.Escape);
                 Assert.Equal(GAMESCREENTYPE.NONE, run.Screen);
-                GamePad.SetState(new GamePadState(Vector2.Zero, Vector2.Zero, 0, 0, Buttons.Back));
-                run.Frames(1);
-                GamePad.SetState(new GamePadState());
-                run.Frames(9);
+                run.PressPad(Buttons.Back);
+                run.Frames(8);
                 Assert.Equal(GAMESCREENTYPE.QUITYESNO, run.Screen);
                 run.Type(Keys.Enter);
                 Assert.Equal(GAMESCREENTYPE.NONE, run.Screen);

@@ -125,9 +125,7 @@ namespace Bash.Tests
                 Main.GetHero().Reset(new Vector3(-3.8f, 15.8f, -146.6f));
                 GameRun.Ground(15.8f);
                 run.Frames(2);
-                GamePad.SetState(new GamePadState(Vector2.Zero, Vector2.Zero, 0, 0, Buttons.Y));
-                run.Frames(2);
-                GamePad.SetState(new GamePadState());
+                run.PressPad(Buttons.Y);
                 Assert.False(MinigameManager.IsGameLoaded());
                 Assert.True(HUD.HasInformaticMessages());
 
