@@ -278,13 +278,20 @@ namespace Bash.Tests
         }
 
         [Fact]
-        public void InformaticMessagesShowOneAtATimeAndNoTwoOfAType()
+        public void HudCountsScrapUpAndShowsOneMessageAtATime()
         {
             using (var run = Play())
             {
+                HeroData.ScrapAmount += 100;
+                run.Frames(1);
+                Assert.Equal(10, (int)GameRun.Field(typeof(HUD), "m_OldScrapAmount"));
+                run.Frames(60);
+                Assert.Equal(HeroData.ScrapAmount, (int)GameRun.Field(typeof(HUD), "m_OldScrapAmount"));
+
+                // No two messages of one type are queued.
                 HUD.AddInformaticMessage(new InformaticMessage(InformaticMessageType.SAVE_CHECKPOINT));
                 HUD.AddInformaticMessage(new InformaticMessage(InformaticMessageType.SAVE_CHECKPOINT));
-                Assert.True(HUD.HasInformaticMessages());
+                Assert.Equal(1, ((System.Collections.IList)GameRun.Field(typeof(HUD), "m_InformaticMessages")).Count);
                 run.Frames(60 * 8);
                 Assert.False(HUD.HasInformaticMessages());
             }
