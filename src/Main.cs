@@ -364,6 +364,7 @@ namespace Bash
             {
                 m_Hero.Reset(Level.LastSavePosition);
                 m_Hero.Rotation.Y = Level.LastSaveRotation;
+                m_Hero.CalcDirection();
 
                 Camera.SetPosition(Level.LastSavePosition);
                 Camera.SetLookat(Level.LastSavePosition);
@@ -386,6 +387,8 @@ namespace Bash
             m_Hero.Reset(new Vector3(0, 0, 0));
             m_Hero.Rotation = new Vector3(0, 0, 0);
             m_Hero.ResetWeapon();
+            Level.LastSavePosition = Vector3.Zero;
+            Level.LastSaveRotation = 0;
 
             Camera.SetPosition(new Vector3(0, 3f, 5f));
             Camera.SetLookat(new Vector3(0, 0, 0));

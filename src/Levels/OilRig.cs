@@ -1057,6 +1057,8 @@ namespace Bash.Levels
 		
 		public override void ResetFromDying()
 		{
+			base.ResetFromDying();
+
 			// Verwijder de pickups indien de hero ze al opgenomen heeft
 			if (Main.GetWeapon().InflaminatorEnabled)
 				PickupManager.Remove(m_InflaminatorPickup);
@@ -1065,8 +1067,6 @@ namespace Bash.Levels
 			
 			Sound.StopHelicopter();
 			m_PlayHelicopterSound = false;
-			
-			base.ResetFromDying();
 		}
 		
 		public override void Reset()

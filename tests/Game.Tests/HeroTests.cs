@@ -1,8 +1,10 @@
+using System.Collections.Generic;
 using Bash.Bullets;
 using Bash.HeroNS;
 using Bash.HUDNS;
 using Bash.Levels;
 using Bash.Managers;
+using Bash.Pickups;
 using Bash.Utils;
 using Microsoft.Xna.Framework;
 using Microsoft.Xna.Framework.Input;
@@ -235,6 +237,16 @@ namespace Bash.Tests
         {
             using (var run = Play())
             {
+                // The level's Inflaminator pickup is taken before the death.
+                GameRun.Ground(17);
+                Main.GetHero().Reset(new Vector3(251.829f, 17f, -323.534f));
+                run.Frames(3);
+                Assert.True(Main.GetWeapon().InflaminatorEnabled);
+                GameRun.Ground(0);
+                Main.GetHero().Reset(Vector3.Zero);
+                // The second save zone's facing.
+                Level.LastSaveRotation = -(float)System.Math.PI / 2;
+
                 HeroData.ScrapAmount = 50;
                 HeroData.HealthTorso = 0;
                 run.Frames(2);
@@ -250,6 +262,11 @@ namespace Bash.Tests
                 Assert.Equal(0, Vector3.Distance(Level.LastSavePosition, Main.GetHero().Position), 2);
                 Assert.Equal(100, HeroData.HealthTorso);
                 Assert.Equal(HeroData.ScrapAmountAtLastSavePoint, HeroData.ScrapAmount);
+                // He faces, and so moves and shoots, along the saved facing.
+                Assert.Equal(1, Main.GetHero().Direction.X, 3);
+                Assert.Equal(0, Main.GetHero().Direction.Z, 3);
+                Assert.DoesNotContain((List<Pickup>)GameRun.Field(typeof(PickupManager), "m_Pickups"),
+                    pickup => pickup is PickupWeaponInflaminator);
             }
         }
 

@@ -190,6 +190,9 @@ namespace Bash.Tests
                 run.Frames(30);
                 Assert.NotEqual(Vector3.Zero, Main.GetHero().Position);
 
+                // The boss intro saves at the arena.
+                Bash.Levels.Level.LastSavePosition = new Vector3(165, 17, -525);
+                Bash.Levels.Level.LastSaveRotation = 1;
                 GameScreenManager.ShowCredits(new GameTime(System.TimeSpan.Zero, System.TimeSpan.Zero));
                 run.Frames(10);
                 Assert.Equal(GAMESCREENTYPE.CREDITS, run.Screen);
@@ -200,6 +203,8 @@ namespace Bash.Tests
                 run.Frames(400);
                 Assert.Equal(GAMESCREENTYPE.START, run.Screen);
                 Assert.Equal(Vector3.Zero, Main.GetHero().Position);
+                Assert.Equal(Vector3.Zero, Bash.Levels.Level.LastSavePosition);
+                Assert.Equal(0, Bash.Levels.Level.LastSaveRotation);
             }
         }
     }
