@@ -15,6 +15,16 @@ packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //'
 runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 status=0
 rm -rf TestResults && mkdir -p TestResults
+# Each test process has a home folder of its own, so a player's saved settings are never touched,
+# and a time limit, so a hang ends; one that writes no result file counts as a failed test.
+home=$(mktemp -d)
+missing=0
+run() {
+    local result=TestResults/$1.xml
+    shift
+    HOME="$home" timeout 300 mono "$runner" "$dll" -noshadow "$@" -xml "$result" || status=1
+    [ -f "$result" ] || { echo "$result: not written (hung or crashed)"; missing=$((missing + 1)); }
+}
 for p in $projects; do
     name=$(basename "$p" | sed 's/\.[a-z]*proj$//')
     dll=$(dirname "$p")/bin/Debug/net48/$name.dll
@@ -32,19 +42,20 @@ for f in sorted(glob.glob(sys.argv[1] + "/*.cs")):
             print(cls[0].group(1) + "." + c + "." + m)
 PY
 ); do
-            mono "$runner" "$dll" -noshadow -method "$test" -xml "TestResults/$test.xml" || status=1
+            run "$test" -method "$test"
         done
     else
-        mono "$runner" "$dll" -noshadow -xml "TestResults/$name.xml" || status=1
+        run "$name"
     fi
 done
-python3 - TestResults/*.xml <<'PY' || status=1
+python3 - $missing TestResults/*.xml <<'PY' || status=1
 import sys, xml.etree.ElementTree as ET
-passed = failed = 0
-for f in sys.argv[1:]:
+passed, failed = 0, int(sys.argv[1])
+for f in sys.argv[2:]:
     for a in ET.parse(f).getroot().iter("assembly"):
         passed += int(a.get("passed", 0)); failed += int(a.get("failed", 0)) + int(a.get("errors", 0))
 print(f"{passed} passed, {failed} failed")
 sys.exit(1 if failed or not passed else 0)
 PY
+rm -rf "$home"
 exit $status

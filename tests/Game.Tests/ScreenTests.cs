@@ -88,7 +88,8 @@ namespace Bash.Tests
             using (var run = new GameRun())
             {
                 run.Type(Keys.Enter, Keys.Up, Keys.Enter, Keys.Left, Keys.Enter);
-                // The quit ended the loop, so Run returns at once.
+                // The quit closed the window and ended the loop, so Run returns at once.
+                Assert.Empty(System.Windows.Forms.Application.OpenForms);
                 run.Game.Run();
             }
         }
