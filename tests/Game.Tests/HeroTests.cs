@@ -192,8 +192,6 @@ namespace Bash.Tests
 
                 // The level's first Froster ammo, at the floor's height.
                 GameRun.Ground(0);
-                Main.GetHero().Reset(Vector3.Zero);
-                HeroData.Ammo = 1;
                 Main.GetHero().Reset(new Vector3(-16.440f, 0f, -20.055f));
                 HeroData.Ammo = 1;
                 run.Frames(3);

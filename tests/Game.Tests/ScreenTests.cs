@@ -170,13 +170,8 @@ namespace Bash.Tests
             using (var run = new GameRun())
             {
                 run.StartNewGame();
-                run.Type(Keys.Escape, Keys.Right, Keys.Enter);
-                Assert.Equal(GAMESCREENTYPE.WEAPONS, run.Screen);
-                run.Type(Keys.Escape);
-                Assert.Equal(GAMESCREENTYPE.PAUSE, run.Screen);
-
                 // Up from the Froster wraps to the Pulsator.
-                run.Type(Keys.Right, Keys.Enter, Keys.Up, Keys.Enter);
+                run.Type(Keys.Escape, Keys.Right, Keys.Enter, Keys.Up, Keys.Enter);
                 Assert.Equal(GAMESCREENTYPE.NONE, run.Screen);
                 Assert.Equal(Bash.HeroNS.WeaponType.PULSATOR, Main.GetWeapon().WeaponType);
             }

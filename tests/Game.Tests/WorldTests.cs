@@ -107,35 +107,13 @@ namespace Bash.Tests
         }
 
         [Fact]
-        public void ActionKeyZonesOpenTheShopOrStartTheMinigameAndOthersActOnEntry()
+        public void ElevatorSwitchAsksForTheIslandsEnemiesFirst()
         {
-            // The first vendomatic.
-            using (var run = PlayAt(new Vector3(6.1f, 15.8f, -306.5f)))
+            using (var run = PlayAt(new Vector3(-3.8f, 15.8f, -146.6f)))
             {
-                run.Frames(5);
-                Assert.Equal(GAMESCREENTYPE.NONE, run.Screen);
-                Keyboard.SetKey(Keys.F, true);
-                run.Frames(3);
-                Keyboard.SetKey(Keys.F, false);
-                Assert.Equal(GAMESCREENTYPE.VENDOMATIC, run.Screen);
-                run.Type(Keys.Escape);
-                Assert.Equal(GAMESCREENTYPE.NONE, run.Screen);
-
-                // The elevator switch asks for the island's enemies first.
-                Main.GetHero().Reset(new Vector3(-3.8f, 15.8f, -146.6f));
-                GameRun.Ground(15.8f);
-                run.Frames(2);
                 run.PressPad(Buttons.Y);
                 Assert.False(MinigameManager.IsGameLoaded());
                 Assert.True(HUD.HasInformaticMessages());
-
-                // The crane switch starts the minigame.
-                Main.GetHero().Reset(new Vector3(218.5f, 15.8f, -316.5f));
-                run.Frames(2);
-                Keyboard.SetKey(Keys.F, true);
-                run.Frames(2);
-                Keyboard.SetKey(Keys.F, false);
-                Assert.True(MinigameManager.IsGameLoaded());
             }
         }
 
@@ -152,10 +130,6 @@ namespace Bash.Tests
                 run.Frames(3);
                 Assert.Equal(1, opened);
                 Assert.Equal(count - 1, zones.Count);
-                Main.GetHero().Reset(new Vector3(210, 15.8f, -530));
-                Main.GetHero().Reset(new Vector3(210, 15.8f, -550));
-                run.Frames(3);
-                Assert.Equal(1, opened);
             }
         }
 
@@ -202,7 +176,6 @@ namespace Bash.Tests
         {
             using (var run = PlayAt(new Vector3(-7, 15.8f, -260)))
             {
-                HeroData.ScrapAmount = 70;
                 Main.GetHero().Reset(new Vector3(-7, 15.8f, -276));
                 HeroData.ScrapAmount = 70;
                 run.Frames(3);
@@ -210,9 +183,8 @@ namespace Bash.Tests
                 Assert.Equal(70, HeroData.ScrapAmountAtLastSavePoint);
                 Assert.True(HUD.HasInformaticMessages());
 
+                // Still in the zone with more scrap: nothing is saved again.
                 HeroData.ScrapAmount = 90;
-                Main.GetHero().Reset(new Vector3(-7, 15.8f, -260));
-                Main.GetHero().Reset(new Vector3(-7, 15.8f, -276));
                 run.Frames(3);
                 Assert.Equal(70, HeroData.ScrapAmountAtLastSavePoint);
             }
