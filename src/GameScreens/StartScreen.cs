@@ -192,7 +192,6 @@ namespace Bash.GameScreens
         /// <returns></returns>
         public override bool IsDone()
         {
-            // Always true, so the menu never blocks the switch to m_NextScreenType.
             return true;
         }
         #endregion
