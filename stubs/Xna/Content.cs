@@ -7,11 +7,6 @@ using Microsoft.Xna.Framework.Graphics;
 
 namespace Microsoft.Xna.Framework.Content
 {
-    public class ContentLoadException : Exception
-    {
-        public ContentLoadException(string message, Exception innerException) : base(message, innerException) { }
-    }
-
     public class ContentManager
     {
         readonly Dictionary<string, object> m_Loaded = new Dictionary<string, object>();
@@ -23,14 +18,7 @@ namespace Microsoft.Xna.Framework.Content
             object asset;
             if (m_Loaded.TryGetValue(assetName, out asset)) return (T)asset;
             string path = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, RootDirectory ?? "", assetName + ".xnb");
-            try
-            {
-                File.ReadAllBytes(path);
-            }
-            catch (IOException e)
-            {
-                throw new ContentLoadException("Error loading \"" + assetName + "\". File not found.", e);
-            }
+            File.ReadAllBytes(path);
             asset = Blank(typeof(T));
             m_Loaded[assetName] = asset;
             return (T)asset;

@@ -60,7 +60,7 @@ namespace Microsoft.Xna.Framework
 
     public class Game : IDisposable
     {
-        public static readonly TimeSpan TargetElapsedTime = TimeSpan.FromTicks(TimeSpan.TicksPerSecond / 60);
+        static readonly TimeSpan TargetElapsedTime = TimeSpan.FromTicks(TimeSpan.TicksPerSecond / 60);
 
         readonly List<GameComponent> m_Components = new List<GameComponent>();
         internal GraphicsDeviceManager m_GraphicsManager;
@@ -256,10 +256,7 @@ namespace Microsoft.Xna.Framework
         public GraphicsDeviceInformation GraphicsDeviceInformation { get; private set; }
     }
 
-    public class NoSuitableGraphicsDeviceException : Exception
-    {
-        public NoSuitableGraphicsDeviceException(string message) : base(message) { }
-    }
+    public class NoSuitableGraphicsDeviceException : Exception { }
 
     public class GraphicsDeviceManager
     {

@@ -295,13 +295,11 @@ namespace Microsoft.Xna.Framework.Graphics
 
     public class EffectTechnique
     {
-        public EffectTechnique(string name)
+        public EffectTechnique()
         {
-            Name = name;
             Passes = new EffectPassCollection { new EffectPass() };
         }
 
-        public string Name { get; private set; }
         public EffectPassCollection Passes { get; private set; }
     }
 
@@ -315,7 +313,7 @@ namespace Microsoft.Xna.Framework.Graphics
             get
             {
                 EffectTechnique technique;
-                if (!m_Techniques.TryGetValue(name, out technique)) m_Techniques[name] = technique = new EffectTechnique(name);
+                if (!m_Techniques.TryGetValue(name, out technique)) m_Techniques[name] = technique = new EffectTechnique();
                 return technique;
             }
         }
@@ -443,7 +441,6 @@ namespace Microsoft.Xna.Framework.Graphics
 
         public ModelBoneCollection Bones { get; private set; }
         public ModelMeshCollection Meshes { get; private set; }
-        public object Tag { get; set; }
 
         public void CopyAbsoluteBoneTransformsTo(Matrix[] destinationBoneTransforms)
         {
