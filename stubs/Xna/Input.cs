@@ -56,15 +56,15 @@ namespace Microsoft.Xna.Framework.Input
 
     public static class Keyboard
     {
-        static readonly List<Keys> s_Pressed = new List<Keys>();
+        static readonly List<Keys> m_Pressed = new List<Keys>();
 
-        public static KeyboardState GetState() { return new KeyboardState(s_Pressed.ToArray()); }
+        public static KeyboardState GetState() { return new KeyboardState(m_Pressed.ToArray()); }
 
         /// <summary>The window's key events come in here, in the order the keys went down.</summary>
         public static void SetKey(Keys key, bool down)
         {
-            s_Pressed.Remove(key);
-            if (down) s_Pressed.Add(key);
+            m_Pressed.Remove(key);
+            if (down) m_Pressed.Add(key);
         }
     }
 
@@ -95,17 +95,17 @@ namespace Microsoft.Xna.Framework.Input
 
     public static class Mouse
     {
-        static MouseState s_State;
+        static MouseState m_State;
 
         internal static System.Windows.Forms.Control Window;
 
-        public static MouseState GetState() { return s_State; }
+        public static MouseState GetState() { return m_State; }
 
         /// <summary>The window's mouse events come in here: the cursor in window coordinates, the
         /// left button when it changes (null keeps it) and the wheel turned by a delta.</summary>
         public static void SetState(int x, int y, ButtonState? leftButton, int wheelDelta)
         {
-            s_State = new MouseState(x, y, s_State.ScrollWheelValue + wheelDelta, leftButton ?? s_State.LeftButton);
+            m_State = new MouseState(x, y, m_State.ScrollWheelValue + wheelDelta, leftButton ?? m_State.LeftButton);
         }
 
         /// <summary>Moves the cursor within the game's window.</summary>
@@ -211,12 +211,12 @@ namespace Microsoft.Xna.Framework.Input
 
     public static class GamePad
     {
-        static GamePadState s_State;
+        static GamePadState m_State;
 
         /// <summary>A disconnected pad, unless a state was handed in with SetState.</summary>
-        public static GamePadState GetState(PlayerIndex playerIndex) { return s_State; }
+        public static GamePadState GetState(PlayerIndex playerIndex) { return m_State; }
 
         /// <summary>For a test or a try: the state the pad answers from now on.</summary>
-        public static void SetState(GamePadState state) { s_State = state; }
+        public static void SetState(GamePadState state) { m_State = state; }
     }
 }

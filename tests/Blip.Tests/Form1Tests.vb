@@ -3,19 +3,19 @@
 Public Class Form1Tests
 	Implements IDisposable
 
-	Private ReadOnly m_Form As New Blip.Form1()
+	Private ReadOnly gameForm As New Blip.Form1()
 
 	Public Sub New()
-		m_Form.Show()
+		gameForm.Show()
 	End Sub
 
 	Public Sub Dispose() Implements IDisposable.Dispose
-		m_Form.Close()
-		m_Form.Dispose()
+		gameForm.Close()
+		gameForm.Dispose()
 	End Sub
 
 	Private Function Find(ByVal name As String) As Control
-		Return m_Form.Controls.Find(name, True)(0)
+		Return gameForm.Controls.Find(name, True)(0)
 	End Function
 
 	''' <summary>Board button of 0-based row and column: btn1A is the top left one.</summary>
