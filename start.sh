@@ -6,7 +6,6 @@ cd "$(dirname "$0")"
 if [ -z "${DISPLAY:-}" ]; then
     exec xvfb-run -a bash "$0" "$@"
 fi
-export MONO_IOMAP=all
 case "${1:-}" in
     blip) project=src/App.vbproj; exe=src/bin/App/Debug/net48/App.exe ;;
     game) project=src/Game.csproj; exe=src/bin/Game/Debug/net48/Game.exe ;;

@@ -6,7 +6,6 @@ cd "$(dirname "$0")/.."
 if [ -z "${DISPLAY:-}" ]; then
     exec xvfb-run -a bash "$0" "$@"
 fi
-export MONO_IOMAP=all
 projects="tests/Blip.Tests/Blip.Tests.vbproj tests/Game.Tests/Game.Tests.csproj"
 for p in $projects; do
     dotnet build "$p" -nologo -v q || { echo "0 passed, 1 failed"; exit 1; }
