@@ -529,7 +529,8 @@ namespace Bash
             }
 
             float movementamount = 0;
-            if (mouse.X != m_PreviousMouseState.X)
+            // The cursor was put back in the centre last frame, so any other X is a movement.
+            if (mouse.X != m_HalfScreenWidth)
             {
                 // With the default divisor of 300, moving 150 pixels turns the hero 0.5 radians.
                 movementamount = (mouse.X - m_HalfScreenWidth) / (float)m_MouseSensitivity;

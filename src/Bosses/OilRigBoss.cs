@@ -233,11 +233,11 @@ namespace Bash.Bosses
 
 		/// <summary>
 		/// Runs at the end of each loop of the barrel animation. A shot is fired on every pass,
-		/// including the pass that starts the end sequence, so a burst fires 11 shots. The counter
-		/// is reset to 0 and then incremented, so later bursts count from 1.
+		/// including the pass that starts the end sequence, so every burst fires 10 shots.
 		/// </summary>
 		void m_AnimationShooting_AnimationEnded(object sender, EventArgs e)
 		{
+			m_NumberTimesShot++;
 			if(m_NumberTimesShot >= MAX_MINIGUN_NUMBER_TIMES_SHOT)
 			{
 				m_NumberTimesShot = 0;
@@ -251,9 +251,6 @@ namespace Bash.Bosses
 				Animator.RunController(m_AnimationEndShootingSequence);
 			}
 			
-			// Still runs after the reset above, which leaves m_NumberTimesShot at 1 when the next
-			// burst starts.
-			m_NumberTimesShot++;
 			m_NumberTimesAttackUsed++;
 			Fire();
 		}

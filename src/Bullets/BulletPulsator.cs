@@ -38,8 +38,7 @@ namespace Bash.Bullets
                 m_DistanceFromEnemy = Vector3.Distance(owner.Position, targetPos.Value);
 
             this.BoundingSphere.Center = position + velocity * (m_DistanceFromEnemy != null ? (float) m_DistanceFromEnemy : 3f);
-            // The radius grows fourfold on every Init, so it keeps growing on each reuse of the
-            // shared instance.
+            // base.Init makes a new sphere of radius 0.5 on every Init, so the beam's radius is 2.
             BoundingSphere.Radius *= 4.0f;
 
             // These set shared shader parameters, so the last beam initialised decides the look.

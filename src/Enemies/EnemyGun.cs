@@ -80,11 +80,11 @@ namespace Bash.Enemies
                 m_BonePoseCollector.AnimateArms(this.m_AnimationFire2, null, 0);
             }
 
-            // The index is toggled before Fire, so the arm animated here differs from the bone the
-            // bullet spawns at: fire1 plays while the shot leaves b_pols_rechts.
-            m_CurrentBulletSpawningPoint = ++m_CurrentBulletSpawningPoint % 2;
-
+            // The index is toggled after Fire, so the shot leaves the wrist of the arm animated
+            // here: fire1 plays while the shot leaves b_pols_links.
             Fire();
+
+            m_CurrentBulletSpawningPoint = ++m_CurrentBulletSpawningPoint % 2;
         }
 
         protected override void Dispose(bool disposing)

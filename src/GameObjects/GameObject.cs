@@ -201,11 +201,12 @@ namespace Bash.GameObjects
 
             foreach( ModelMesh mesh in Model.Meshes )
             {
-                // Each mesh sphere becomes a cube, then is shifted by the bone-and-world
-                // translation only; rotation and scale of the bone are not applied to its extent.
+                // Each mesh sphere becomes a cube, then is shifted by the bone translation only;
+                // rotation and scale of the bone are not applied to its extent. The box stays in
+                // model space, since BoundingBox applies World.
                 BoundingBox meshBB  = BoundingBox.CreateFromSphere( mesh.BoundingSphere );
-                meshBB.Min          = ( meshBB.Min + ( m_BoneTransforms[mesh.ParentBone.Index] * World ).Translation );
-                meshBB.Max          = ( meshBB.Max + ( m_BoneTransforms[mesh.ParentBone.Index] * World ).Translation );
+                meshBB.Min          = ( meshBB.Min + m_BoneTransforms[mesh.ParentBone.Index].Translation );
+                meshBB.Max          = ( meshBB.Max + m_BoneTransforms[mesh.ParentBone.Index].Translation );
                 worldBB             = BoundingBox.CreateMerged( worldBB, meshBB );
             }
 

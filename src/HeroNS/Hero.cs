@@ -691,8 +691,9 @@ namespace Bash.HeroNS
             // Random.Next(0, 2) returns 0 or 1, so each variation has an even chance.
             m_CurrentIdleLegsAnimation = m_Random.Next(0, 2) == 0 ? m_AnimationIdleHead1 : m_AnimationIdleHead2;
             m_CurrentIdleLegsAnimation.ElapsedTime = 0;
-            // A handler is attached every time this runs and is never detached, so a controller
-            // chosen repeatedly accumulates handlers; each one only resets to the idle legs clip.
+            // The handler is detached before it is attached, so a controller chosen repeatedly
+            // holds it once.
+            m_CurrentIdleLegsAnimation.AnimationEnded -= m_CurrentIdleAnimation_AnimationEnded;
             m_CurrentIdleLegsAnimation.AnimationEnded += m_CurrentIdleAnimation_AnimationEnded;
         }
 

@@ -52,6 +52,13 @@ namespace Bash.HeroNS
         {
             base.Load(filename, shader);
 
+            // The controllers of an earlier Load are let go before new ones are made.
+            if (m_AnimationGameScreen != null)
+            {
+                m_AnimationGameScreen.Dispose();
+                m_AnimationInGame.Dispose();
+            }
+
             // Load animation for gamescreen and ingame
             m_AnimationGameScreen = new AnimationController(Game, Animator.Animations["gamescreen"]);
             m_AnimationInGame = new AnimationController(Game, Animator.Animations["in_game"]);

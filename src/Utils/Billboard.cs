@@ -59,10 +59,17 @@ namespace Bash.Utils
             vertices[3].Position.Y = height / 2;
             vertices[3].Position.Z = 0;
 
-            // Texture coordinates set by a rotation persist; a later call without a matching case
-            // reuses the last rotation's mapping.
+            // Every rotation sets all four texture coordinates; Zero puts back the mapping Init
+            // gives.
             switch (rotation)
             {
+                case BillboardRotation.Zero:
+                    m_Vertices[0].TextureCoordinate = Vector2.One;
+                    m_Vertices[1].TextureCoordinate = Vector2.UnitY;
+                    m_Vertices[2].TextureCoordinate = Vector2.Zero;
+                    m_Vertices[3].TextureCoordinate = Vector2.UnitX;
+
+                    break;
                 case BillboardRotation.Ninety:    
                     m_Vertices[0].TextureCoordinate = Vector2.UnitY;
                     m_Vertices[1].TextureCoordinate = Vector2.Zero;

@@ -45,9 +45,6 @@ namespace Bash.Utils
             set 
             { 
                 m_Rotation = value;
-                // The matrix is built from the center at assignment time, so changing Center later
-                // has no effect until Rotation is set again.
-                m_TranslatedRotation = Matrix.CreateTranslation(m_Center - m_RotationPoint) * value * Matrix.CreateTranslation(m_RotationPoint);
             }
         }
 
@@ -55,6 +52,9 @@ namespace Bash.Utils
         {
             get
             {
+                // Built from the current center, pivot and rotation, so it follows a change to any
+                // of them.
+                m_TranslatedRotation = Matrix.CreateTranslation(m_Center - m_RotationPoint) * m_Rotation * Matrix.CreateTranslation(m_RotationPoint);
                 m_World = m_TranslatedRotation;
                 return m_World;
             }
@@ -79,11 +79,8 @@ namespace Bash.Utils
         {
             get
             {
-                BoundingBox translated = AABB;
-                // Only two corners are transformed and then re-ordered per axis, so under rotation
-                // this box may not enclose the whole rotated box.
-                translated.Min = Vector3.Transform(translated.Min, World);
-                translated.Max = Vector3.Transform(translated.Max, World);
+                // All eight corners are transformed, so the box encloses the whole rotated box.
+                BoundingBox translated = BoundingBox.CreateFromPoints(AABB.GetCorners().Select(corner => Vector3.Transform(corner, World)));
 
                 if (translated.Min.X > translated.Max.X)
                 {

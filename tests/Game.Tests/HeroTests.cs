@@ -65,6 +65,10 @@ namespace Bash.Tests
                 Mouse.SetState(512 + 155, 384, null, 0);
                 run.Frames(1);
                 Assert.Equal(-0.5f, Main.GetHero().Rotation.Y, 2);
+                // Moved on at the same speed while also moving up, it turns as far again.
+                Mouse.SetState(512 + 155, 384 - 10, null, 0);
+                run.Frames(1);
+                Assert.Equal(-1f, Main.GetHero().Rotation.Y, 2);
 
                 // A wall 1 unit ahead stops the hero before it.
                 GameRun.Ground(0, -1.5f);
@@ -139,7 +143,9 @@ namespace Bash.Tests
                 // The Froster fires once a press.
                 Assert.Equal(ammo - 1, HeroData.Ammo);
 
-                // The Pulsator fires every frame the button is held.
+                // The Pulsator fires every frame the button is held. Its beam is drawn unturned,
+                // also after the boss's fire was drawn turned half round.
+                Billboard.Draw(Vector3.Zero, 1, 1, BillboardRotation.OneEighty, TECHNIQUE.HighVoltage);
                 Main.GetWeapon().WeaponType = WeaponType.PULSATOR;
                 ammo = HeroData.Ammo;
                 Mouse.SetState(512, 384, ButtonState.Pressed, 0);
@@ -147,6 +153,7 @@ namespace Bash.Tests
                 Mouse.SetState(512, 384, ButtonState.Released, 0);
                 run.Frames(1);
                 Assert.Equal(ammo - 3, HeroData.Ammo);
+                Assert.Equal(Vector2.One, ((Microsoft.Xna.Framework.Graphics.VertexPositionTexture[])GameRun.Field(typeof(Billboard), "m_Vertices"))[0].TextureCoordinate);
 
                 HeroData.Ammo = 0;
                 Mouse.SetState(512, 384, ButtonState.Pressed, 0);

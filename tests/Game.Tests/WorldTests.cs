@@ -8,6 +8,7 @@ using Bash.Levels;
 using Bash.Managers;
 using Bash.Minigames;
 using Microsoft.Xna.Framework;
+using Microsoft.Xna.Framework.Graphics;
 using Microsoft.Xna.Framework.Input;
 using Xunit;
 
@@ -68,6 +69,26 @@ namespace Bash.Tests
                 // They fire on the hero, then turn to him and roll up to about 15 units.
                 run.Frames(100);
                 Assert.True(HeroData.HealthTorso < 100, "torso " + HeroData.HealthTorso);
+
+                // A gun's shot leaves the wrist of the arm whose fire clip plays, the left one
+                // for fire1 and the right one for fire2, and the next shot the other wrist.
+                EnemyGun gun = enemies.OfType<EnemyGun>().First();
+                var root = new ModelBone("Root", 0, null);
+                var wrists = new[] { root, new ModelBone("b_pols_links", 1, root), new ModelBone("b_pols_rechts", 2, root) };
+                wrists[1].Transform = Matrix.CreateTranslation(-1, 0, 0);
+                wrists[2].Transform = Matrix.CreateTranslation(1, 0, 0);
+                gun.Animator = new Xclna.Xna.Animation.ModelAnimator(run.Game, new Model(wrists, new ModelMesh[0]));
+                var bullets = (List<Bash.Bullets.Bullet>)GameRun.Field(typeof(BulletManager), "m_Bullets");
+                var fire1 = (Xclna.Xna.Animation.AnimationController)GameRun.Field(gun, "m_AnimationFire1");
+                var sides = new List<float>();
+                for (int shot = 0; shot < 2; shot++)
+                {
+                    fire1.Enabled = false;
+                    typeof(Enemy).GetMethod("Reload", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(gun, null);
+                    sides.Add(bullets.Last().Position.X);
+                    Assert.Equal(fire1.Enabled ? -1 : 1, sides.Last(), 3);
+                }
+                Assert.NotEqual(sides[0], sides[1]);
                 Main.GetHero().Reset(new Vector3(0, 0, -85));
                 Unhurt(run, 1200);
                 foreach (Enemy enemy in enemies)
@@ -103,6 +124,21 @@ namespace Bash.Tests
                 Assert.Contains(pickups.Cast<Bash.Pickups.Pickup>(), p => p.GetPickupType() == Bash.Pickups.PickupType.SCRAP);
                 Assert.Empty(ghosts);
                 Assert.Equal(scrap + target.PointsWhenKilled, HeroData.ScrapAmount);
+            }
+        }
+
+        [Fact]
+        public void ObjectLoadedWhereItStandsHasItsBoxThere()
+        {
+            using (var run = new GameRun())
+            {
+                // A bullet's model of one mesh of radius 0.5 at its origin.
+                var root = new ModelBone("Root", 0, null);
+                var model = new Model(new[] { root }, new[] { new ModelMesh(root, new BoundingSphere(Vector3.Zero, 0.5f), new ModelMeshPart[0]) });
+                ((Dictionary<string, object>)GameRun.Field(Bash.GameObjects.GameObject.Content, "m_Loaded"))["Models/Weapons/bullet"] = model;
+                var bullet = new Bash.Bullets.BulletFroster();
+                bullet.Init(new Vector3(10, 0, 0), Vector3.Zero, Main.GetHero(), null);
+                Assert.Equal(new BoundingBox(new Vector3(9.5f, -0.5f, -0.5f), new Vector3(10.5f, 0.5f, 0.5f)), bullet.BoundingBox);
             }
         }
 
@@ -295,6 +331,20 @@ namespace Bash.Tests
                 Assert.True(Vector3.Distance(start, Main.GetHero().Position) > 5, "moved to " + Main.GetHero().Position);
                 Assert.Equal(15.4f, Main.GetHero().Position.Y, 1);
                 Assert.True(Vector3.Distance(Bash.CameraNS.Camera.Lookat, Main.GetHero().Position + new Vector3(0, 2.5f, 0)) < 1.5f);
+
+                // The arm's box encloses its turned corners.
+                var arm = Rig<Bash.Utils.OOBB>("m_KraanBB");
+                foreach (Vector3 corner in arm.AABB.GetCorners())
+                {
+                    Vector3 turned = Vector3.Transform(corner, arm.World);
+                    Assert.True(arm.TranslatedAABB.Intersects(new BoundingSphere(turned, 0.001f)), "corner " + turned);
+                }
+                // A box stands around its centre before it is ever turned, and follows a new one.
+                var box = new Bash.Utils.OOBB(new Vector3(18, 15, -307), new Vector3(106, 24, -302), new Vector3(62, 0, -304));
+                Assert.Equal(new Vector3(106, 24, -302), box.TranslatedAABB.Max);
+                box.Rotation = Matrix.Identity;
+                box.Center += new Vector3(10, 0, 0);
+                Assert.Equal(new Vector3(116, 24, -302), box.TranslatedAABB.Max);
 
                 // Off the arm the camera eases again.
                 Main.GetHero().Reset(new Vector3(60, 15.4f, -330));

@@ -212,18 +212,18 @@ namespace Bash.Minigames.ElectrifyNS
         }
 
         /// <summary>
-        /// Only one orb is removed per frame. If two are due together, the second goes on a later
-        /// frame, and an orb below the screen adds an error on every frame it stays.
+        /// Every orb that is due is removed in the same frame, so an orb below the screen adds
+        /// one error.
         /// </summary>
         private void CheckOrbOnTheMove()
         {
-            Orb orbToDelete = null;
+            List<Orb> orbsToDelete = new List<Orb>();
 
             foreach (Orb orb in m_ActiveOrbs)
             {
                 if (orb.GetPosition().Y > Settings.SCREEN_HEIGHT)
                 {
-                    orbToDelete = orb;
+                    orbsToDelete.Add(orb);
                     Electrify.AddError();
                 }
 
@@ -236,13 +236,13 @@ namespace Bash.Minigames.ElectrifyNS
 
                 if (orb.MayOrbBeKilled())
                 {
-                    orbToDelete = orb;
+                    orbsToDelete.Add(orb);
                 }
             }
 
-            if (orbToDelete != null)
+            foreach (Orb orb in orbsToDelete)
             {
-                m_ActiveOrbs.Remove(orbToDelete);
+                m_ActiveOrbs.Remove(orb);
             }
         }
 
