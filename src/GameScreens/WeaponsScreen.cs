@@ -88,10 +88,10 @@ namespace Bash.GameScreens
 			m_WeaponEmptyButtonNormalRect = m_SpriteSheet.SourceRectangle("menu-weapons-empty-normal");
 			m_WeaponEmptyButtonHoverRect = m_SpriteSheet.SourceRectangle("menu-weapons-empty-hover");
 
-			// Slot 0 sits two button heights plus one spacing above the vertical centre. Slots 1
+			// Slot 0 sits two button heights plus two spacings above the vertical centre. Slots 1
 			// and 2 sit one height and zero heights above it, and slot 3 sits one height plus
 			// spacing below it.
-			ScreenButton b = new ScreenButton(m_SpriteSheet.Texture, m_WeaponFrosterButtonNormalRect, m_WeaponFrosterButtonHoverRect, GAMESCREENTYPE.PAUSE, (int)(m_ButtonOffsetX * Main.SCALE_FACTOR_WIDTH), ((m_GraphicsDevice.Viewport.Height / 2) - (int)(m_ButtonHeigt * 2 * Main.SCALE_FACTOR_HEIGHT) - m_ButtonSpacingY -  m_ButtonOffsetY));
+			ScreenButton b = new ScreenButton(m_SpriteSheet.Texture, m_WeaponFrosterButtonNormalRect, m_WeaponFrosterButtonHoverRect, GAMESCREENTYPE.PAUSE, (int)(m_ButtonOffsetX * Main.SCALE_FACTOR_WIDTH), ((m_GraphicsDevice.Viewport.Height / 2) - (int)(m_ButtonHeigt * 2 * Main.SCALE_FACTOR_HEIGHT) - 2 * m_ButtonSpacingY -  m_ButtonOffsetY));
 			// Up and Down hold list indices, so the four slots must be added in this order. The
 			// wrap from 0 to 3 and from 3 to 0 relies on the list holding exactly four buttons.
 			b.ActionIndices.Up = 3;
@@ -296,8 +296,8 @@ namespace Bash.GameScreens
 		{
 			Sound.MenuFadeOut();
 
-			// On a confirmed choice of a locked slot this stores WeaponType.NONE.
-			if (m_ChangeWeapon)
+			// A confirmed choice of a locked slot keeps the original weapon.
+			if (m_ChangeWeapon && (WeaponType)m_MenuButtons[m_CurrentActiveItem].CustomAttribute != WeaponType.NONE)
 				m_Weapon.WeaponType = (WeaponType)m_MenuButtons[m_CurrentActiveItem].CustomAttribute;
 			else
 				m_Weapon.WeaponType = m_OriginalWeaponType;

@@ -189,9 +189,9 @@ namespace Bash.HUDNS
             {
                 // While fading, the size is multiplied by factor × 3, so the message shrinks at
                 // first and then grows to about three times its size. At factor 0.5 the multiplier
-                // is 1.5, times the screen scale.
-                rect.Width = (int)(rect.Width * m_FadeOutFactor * 3.0f * Main.SCALE_FACTOR_WIDTH);
-                rect.Height = (int)(rect.Height * m_FadeOutFactor * 3.0f * Main.SCALE_FACTOR_HEIGHT);
+                // is 1.5; the screen scale is already in the size.
+                rect.Width = (int)(rect.Width * m_FadeOutFactor * 3.0f);
+                rect.Height = (int)(rect.Height * m_FadeOutFactor * 3.0f);
             }
 
             // The message is always centred horizontally, whatever its current size.

@@ -27,7 +27,8 @@ namespace Bash.Utils
         {
             m_Device = Guide.EndShowStorageDeviceSelector(result);
 
-            if (m_Device.IsConnected)
+            // A cancelled selection gives no device, and the defaults stay.
+            if (m_Device != null && m_Device.IsConnected)
             {
                 Read("settings.ini");
             }

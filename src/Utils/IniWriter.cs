@@ -29,7 +29,7 @@ namespace Bash.Utils
 
             // A disconnected or cancelled selection skips the write, leaving any existing file
             // untouched.
-            if (m_Device.IsConnected)
+            if (m_Device != null && m_Device.IsConnected)
             {
                 Write("settings.ini");
             }

@@ -34,8 +34,7 @@ namespace Bash.Utils
         
         public static void ApplyResolution()
         {
-            // Only width is compared, so a new height with the same width is not applied.
-            if (Settings.SCREEN_WIDTH != m_Graphics.PreferredBackBufferWidth)
+            if (Settings.SCREEN_WIDTH != m_Graphics.PreferredBackBufferWidth || Settings.SCREEN_HEIGHT != m_Graphics.PreferredBackBufferHeight)
             {
                 m_Graphics.PreferredBackBufferWidth = Settings.SCREEN_WIDTH;
                 m_Graphics.PreferredBackBufferHeight = Settings.SCREEN_HEIGHT;

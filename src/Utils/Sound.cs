@@ -284,11 +284,12 @@ namespace Bash.Utils
 
         public static void StopHelicopter()
         {
+            m_InGameSounds.Remove(m_HelicopterSound);
             m_HelicopterSound.Stop(AudioStopOptions.Immediate);
             // A stopped cue cannot be played again, so a fresh one is fetched for the next
-            // Helicopter call. This new cue is not in m_InGameSounds, so muting no longer reaches
-            // it.
+            // Helicopter call, and swapped into m_InGameSounds so muting reaches it.
             m_HelicopterSound = m_SoundBank.GetCue("game_helicopter");
+            m_InGameSounds.Add(m_HelicopterSound);
         }
 
         public static void Garage()
@@ -346,7 +347,9 @@ namespace Bash.Utils
         {
             if (m_EmptyGunSound.IsStopped)
             {
+                m_InGameSounds.Remove(m_EmptyGunSound);
                 m_EmptyGunSound = m_SoundBank.GetCue("weapons_empty");
+                m_InGameSounds.Add(m_EmptyGunSound);
             }
             // No empty-gun click while the menu is active.
             if (!m_EmptyGunSound.IsPlaying && m_ActiveGameType != BackgroundMusicType.MENU)
@@ -461,9 +464,12 @@ namespace Bash.Utils
 
         public static void BigBossIsDown()
         {
-            // Stopping retires the cue, so a fresh one is loaded for the next boss fight.
+            // Stopping retires the cue, so a fresh one is loaded for the next boss fight and
+            // swapped into m_InGameSounds.
+            m_InGameSounds.Remove(m_BigBossFire);
             m_BigBossFire.Stop(AudioStopOptions.AsAuthored);
             m_BigBossFire = m_SoundBank.GetCue("crude_fire");
+            m_InGameSounds.Add(m_BigBossFire);
         }
 
         public static void MuteInGameSounds()

@@ -37,7 +37,7 @@ namespace Bash.Utils
                     m_Intro.Play();
                     m_Intro.OnVideoComplete += callback;
                 }
-                catch (Exception) { callback(null, null); }
+                catch (Exception) { m_Intro = null; callback(null, null); }
             }
         }
 

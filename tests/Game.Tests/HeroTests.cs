@@ -272,6 +272,14 @@ namespace Bash.Tests
                 Assert.Equal(0, Main.GetHero().Direction.Z, 3);
                 Assert.DoesNotContain((List<Pickup>)GameRun.Field(typeof(PickupManager), "m_Pickups"),
                     pickup => pickup is PickupWeaponInflaminator);
+
+                // The helicopter, stopped by the death and started again by the second garage
+                // door, pauses with the game.
+                GameRun.Ground(15.8f);
+                Main.GetHero().Reset(new Vector3(240, 15.8f, -550));
+                run.Frames(3);
+                run.Type(Keys.Escape);
+                Assert.True(((Microsoft.Xna.Framework.Audio.Cue)GameRun.Field(typeof(Sound), "m_HelicopterSound")).IsPaused);
             }
         }
 

@@ -174,6 +174,11 @@ namespace Bash.Tests
                 run.Type(Keys.Escape, Keys.Right, Keys.Enter, Keys.Up, Keys.Enter);
                 Assert.Equal(GAMESCREENTYPE.NONE, run.Screen);
                 Assert.Equal(Bash.HeroNS.WeaponType.PULSATOR, Main.GetWeapon().WeaponType);
+
+                // Enter on the locked Inflaminator slot resumes with the weapon the hero had.
+                run.Type(Keys.Escape, Keys.Right, Keys.Enter, Keys.Down, Keys.Enter);
+                Assert.Equal(GAMESCREENTYPE.NONE, run.Screen);
+                Assert.Equal(Bash.HeroNS.WeaponType.PULSATOR, Main.GetWeapon().WeaponType);
             }
         }
 
