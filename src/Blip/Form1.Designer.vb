@@ -20,7 +20,7 @@ Namespace Blip
 		Friend WithEvents btn1C As System.Windows.Forms.Button
 		Friend WithEvents btn1D As System.Windows.Forms.Button
 		Friend WithEvents btn1E As System.Windows.Forms.Button
-		Friend WithEvents Btn1F As System.Windows.Forms.Button
+		Friend WithEvents btn1F As System.Windows.Forms.Button
 		Friend WithEvents btn1G As System.Windows.Forms.Button
 		Friend WithEvents btn1H As System.Windows.Forms.Button
 		Friend WithEvents btn1I As System.Windows.Forms.Button
@@ -112,7 +112,7 @@ Namespace Blip
 			Me.btn1C = New System.Windows.Forms.Button()
 			Me.btn1D = New System.Windows.Forms.Button()
 			Me.btn1E = New System.Windows.Forms.Button()
-			Me.Btn1F = New System.Windows.Forms.Button()
+			Me.btn1F = New System.Windows.Forms.Button()
 			Me.btn1G = New System.Windows.Forms.Button()
 			Me.btn1H = New System.Windows.Forms.Button()
 			Me.btn1I = New System.Windows.Forms.Button()
@@ -237,13 +237,13 @@ Namespace Blip
 			Me.btn1E.TabIndex = 4
 			Me.btn1E.Text = "5"
 			'
-			'Btn1F
+			'btn1F
 			'
-			Me.Btn1F.Location = New System.Drawing.Point(184, 24)
-			Me.Btn1F.Name = "Btn1F"
-			Me.Btn1F.Size = New System.Drawing.Size(32, 32)
-			Me.Btn1F.TabIndex = 5
-			Me.Btn1F.Text = "6"
+			Me.btn1F.Location = New System.Drawing.Point(184, 24)
+			Me.btn1F.Name = "btn1F"
+			Me.btn1F.Size = New System.Drawing.Size(32, 32)
+			Me.btn1F.TabIndex = 5
+			Me.btn1F.Text = "6"
 			'
 			'btn1G
 			'
@@ -852,7 +852,7 @@ Namespace Blip
 			Me.BoardBox.Controls.Add(Me.btn1C)
 			Me.BoardBox.Controls.Add(Me.btn1D)
 			Me.BoardBox.Controls.Add(Me.btn1E)
-			Me.BoardBox.Controls.Add(Me.Btn1F)
+			Me.BoardBox.Controls.Add(Me.btn1F)
 			Me.BoardBox.Controls.Add(Me.btn1G)
 			Me.BoardBox.Controls.Add(Me.btn1H)
 			Me.BoardBox.Controls.Add(Me.btn1I)

@@ -213,7 +213,7 @@ Namespace Blip
 		''' Rebuilds the checkerboard for the current bounds, the same way Form1_Load does, and
 		''' repaints.
 		''' </summary>
-		Private Sub randomize()
+		Private Sub resetBoard()
 			Dim iteration As Integer = 0
 			For iteration = 0 To 80
 				If ((iteration) Mod 2) = 1 Then
@@ -238,7 +238,7 @@ Namespace Blip
 			Me.btn1C.Text = currentNumberLayout(0, 2)
 			Me.btn1D.Text = currentNumberLayout(0, 3)
 			Me.btn1E.Text = currentNumberLayout(0, 4)
-			Me.Btn1F.Text = currentNumberLayout(0, 5)
+			Me.btn1F.Text = currentNumberLayout(0, 5)
 			Me.btn1G.Text = currentNumberLayout(0, 6)
 			Me.btn1H.Text = currentNumberLayout(0, 7)
 			Me.btn1I.Text = currentNumberLayout(0, 8)
@@ -354,7 +354,7 @@ Namespace Blip
 
 
 		Private Sub button_Click(ByVal sender As Object, ByVal e As System.EventArgs) _
-		 Handles btn1A.Click, btn1B.Click, btn1C.Click, btn1D.Click, btn1E.Click, Btn1F.Click, btn1G.Click, btn1H.Click, btn1I.Click, _
+		 Handles btn1A.Click, btn1B.Click, btn1C.Click, btn1D.Click, btn1E.Click, btn1F.Click, btn1G.Click, btn1H.Click, btn1I.Click, _
 		  btn2A.Click, btn2B.Click, btn2C.Click, btn2D.Click, btn2E.Click, btn2F.Click, btn2G.Click, btn2H.Click, btn2I.Click, _
 		  btn3A.Click, btn3B.Click, btn3C.Click, btn3D.Click, btn3E.Click, btn3F.Click, btn3G.Click, btn3H.Click, btn3I.Click, _
 		  btn4A.Click, btn4B.Click, btn4C.Click, btn4D.Click, btn4E.Click, btn4F.Click, btn4G.Click, btn4H.Click, btn4I.Click, _
@@ -388,7 +388,7 @@ Namespace Blip
 			End If
 		End Sub
 
-		Private Sub btn1player_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnModerate.Click
+		Private Sub btnModerate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnModerate.Click
 			BoardBox.Visible = True
 			btnEasy.Visible = False
 			btnModerate.Visible = False
@@ -400,10 +400,10 @@ Namespace Blip
 			' An upper bound of 4 gives a 5 by 5 board.
 			boardGameBounds(1, 0) = 4
 			boardGameBounds(1, 1) = 4
-			randomize()
+			resetBoard()
 		End Sub
 
-		Private Sub btn2Player_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnHard.Click
+		Private Sub btnHard_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnHard.Click
 			BoardBox.Visible = True
 			btnEasy.Visible = False
 			btnModerate.Visible = False
@@ -415,10 +415,10 @@ Namespace Blip
 			' An upper bound of 6 gives a 7 by 7 board.
 			boardGameBounds(1, 0) = 6
 			boardGameBounds(1, 1) = 6
-			randomize()
+			resetBoard()
 		End Sub
 
-		Private Sub btn0players_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEasy.Click
+		Private Sub btnEasy_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEasy.Click
 			BoardBox.Visible = True
 			btnEasy.Visible = False
 			btnModerate.Visible = False
@@ -430,7 +430,7 @@ Namespace Blip
 			' An upper bound of 2 gives a 3 by 3 board.
 			boardGameBounds(1, 0) = 2
 			boardGameBounds(1, 1) = 2
-			randomize()
+			resetBoard()
 		End Sub
 
 		''' <summary>
@@ -440,7 +440,7 @@ Namespace Blip
 		''' </summary>
 		Private Sub lstGameText_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lstGameText.SelectedIndexChanged
 			If btnEasy.Visible = False Then
-				randomize()
+				resetBoard()
 				lstGameText.Items.Clear()
 				lstGameText.Items.Add("Game Rules:")
 				lstGameText.Items.Add("To win, you must have more squares of your color than ")
@@ -482,7 +482,7 @@ Namespace Blip
 			' An upper bound of 8 uses the full 9 by 9 board.
 			boardGameBounds(1, 0) = 8
 			boardGameBounds(1, 1) = 8
-			randomize()
+			resetBoard()
 		End Sub
 	End Class
 End Namespace
