@@ -65,10 +65,10 @@ Namespace Blip
 			' Alternates 0 and 1 by flat index. A row is 9 cells, an odd width, so the parity of
 			' the flat index matches the parity of row plus column, which gives a checkerboard.
 			For iteration = 0 To 80
-				If ((iteration) Mod 2) = 1 Then
-					currentNumberLayout(Math.Floor(iteration / 9), (iteration) Mod 9) = 1
+				If (iteration Mod 2) = 1 Then
+					currentNumberLayout(Math.Floor(iteration / 9), iteration Mod 9) = 1
 				Else
-					currentNumberLayout(Math.Floor(iteration / 9), (iteration) Mod 9) = 0
+					currentNumberLayout(Math.Floor(iteration / 9), iteration Mod 9) = 0
 				End If
 
 			Next
@@ -77,9 +77,9 @@ Namespace Blip
 			' the starting bounds of 8, nothing changes here.
 			For iteration = 0 To 80
 				If Math.Floor(iteration / 9) > boardGameBounds(1, 0) Then
-					currentNumberLayout(Math.Floor(iteration / 9), (iteration) Mod 9) = 99
-				ElseIf (iteration) Mod 9 > boardGameBounds(1, 1) Then
-					currentNumberLayout(Math.Floor(iteration / 9), (iteration) Mod 9) = 99
+					currentNumberLayout(Math.Floor(iteration / 9), iteration Mod 9) = 99
+				ElseIf iteration Mod 9 > boardGameBounds(1, 1) Then
+					currentNumberLayout(Math.Floor(iteration / 9), iteration Mod 9) = 99
 				End If
 			Next
 			bindGrid()
@@ -109,9 +109,9 @@ Namespace Blip
 			' Scores are counted over the whole 9 by 9 array: each 2 counts for red and each 3 for
 			' black.
 			For iteration = 0 To 80
-				If currentNumberLayout(Math.Floor(iteration / 9), (iteration) Mod 9) = 2 Then
+				If currentNumberLayout(Math.Floor(iteration / 9), iteration Mod 9) = 2 Then
 					RedScore += 1
-				ElseIf currentNumberLayout(Math.Floor(iteration / 9), (iteration) Mod 9) = 3 Then
+				ElseIf currentNumberLayout(Math.Floor(iteration / 9), iteration Mod 9) = 3 Then
 					BlackScore += 1
 				End If
 			Next
@@ -197,8 +197,8 @@ Namespace Blip
 			Dim iteration As Integer = 0
 			Dim countNumbers As Integer = 0
 			For iteration = 0 To 80
-				If currentNumberLayout(Math.Floor(iteration / 9), (iteration) Mod 9) = 2 Or _
-				   currentNumberLayout(Math.Floor(iteration / 9), (iteration) Mod 9) = 3 Then
+				If currentNumberLayout(Math.Floor(iteration / 9), iteration Mod 9) = 2 Or _
+				   currentNumberLayout(Math.Floor(iteration / 9), iteration Mod 9) = 3 Then
 					countNumbers += 1
 				End If
 			Next
@@ -216,17 +216,17 @@ Namespace Blip
 		Private Sub resetBoard()
 			Dim iteration As Integer = 0
 			For iteration = 0 To 80
-				If ((iteration) Mod 2) = 1 Then
-					currentNumberLayout(Math.Floor(iteration / 9), (iteration) Mod 9) = 1
+				If (iteration Mod 2) = 1 Then
+					currentNumberLayout(Math.Floor(iteration / 9), iteration Mod 9) = 1
 				Else
-					currentNumberLayout(Math.Floor(iteration / 9), (iteration) Mod 9) = 0
+					currentNumberLayout(Math.Floor(iteration / 9), iteration Mod 9) = 0
 				End If
 			Next
 			For iteration = 0 To 80
 				If Math.Floor(iteration / 9) > boardGameBounds(1, 0) Then
-					currentNumberLayout(Math.Floor(iteration / 9), (iteration) Mod 9) = 99
-				ElseIf (iteration) Mod 9 > boardGameBounds(1, 1) Then
-					currentNumberLayout(Math.Floor(iteration / 9), (iteration) Mod 9) = 99
+					currentNumberLayout(Math.Floor(iteration / 9), iteration Mod 9) = 99
+				ElseIf iteration Mod 9 > boardGameBounds(1, 1) Then
+					currentNumberLayout(Math.Floor(iteration / 9), iteration Mod 9) = 99
 				End If
 			Next
 			bindGrid()
@@ -319,9 +319,9 @@ Namespace Blip
 			' it changes what the next call shows, not this one.
 			For iteration = 0 To 80
 				If Math.Floor(iteration / 9) > boardGameBounds(1, 0) Then
-					currentNumberLayout(Math.Floor(iteration / 9), (iteration) Mod 9) = 99
-				ElseIf (iteration) Mod 9 > boardGameBounds(1, 1) Then
-					currentNumberLayout(Math.Floor(iteration / 9), (iteration) Mod 9) = 99
+					currentNumberLayout(Math.Floor(iteration / 9), iteration Mod 9) = 99
+				ElseIf iteration Mod 9 > boardGameBounds(1, 1) Then
+					currentNumberLayout(Math.Floor(iteration / 9), iteration Mod 9) = 99
 				End If
 			Next
 			' Colours follow the cell code: 99 is blank white, 1 is red, 0 is black, 2 is claimed
@@ -368,7 +368,7 @@ Namespace Blip
 			' the order InitializeComponent adds them. That lets a control index map straight to a
 			' layout cell. Index 40 gives row 4, column 4, which is btn5E.
 			intendedPosition(0) = Math.Floor(BoardBox.Controls.IndexOf(sender) / 9)
-			intendedPosition(1) = (BoardBox.Controls.IndexOf(sender)) Mod 9
+			intendedPosition(1) = BoardBox.Controls.IndexOf(sender) Mod 9
 			' Only unclaimed squares (0 or 1) accept a move. Claimed squares (2, 3) and off-board
 			' cells (99) ignore the click, and the turn does not pass.
 			If currentNumberLayout(intendedPosition(0), intendedPosition(1)) = 0 Or _
@@ -460,9 +460,8 @@ Namespace Blip
 				gameOver = False
 				Dim iteration As Integer = 0
 				For iteration = 0 To 80
-					' The string "1" converts to the Integer 1. Every cell is filled this way,
-					' off-board ones included, before bindGrid repaints.
-					currentNumberLayout(Math.Floor(iteration / 9), iteration Mod 9) = "1"
+					' Every cell is set to 1, off-board ones included, before bindGrid repaints.
+					currentNumberLayout(Math.Floor(iteration / 9), iteration Mod 9) = 1
 					BoardBox.Controls(iteration).BackColor = System.Drawing.Color.Red
 				Next
 				bindGrid()
