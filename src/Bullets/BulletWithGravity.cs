@@ -49,7 +49,7 @@ namespace Bash.Bullets
             // its start.
             if (Position.Y <= -100)
                 m_IsDead = true;
-            if (currentDistance > 100)
+            if (currentDistance > MAX_DISTANCE)
                 m_IsDead = true;
         }
         /// <summary>

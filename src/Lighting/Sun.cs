@@ -106,20 +106,20 @@ namespace Bash.Lighting
         {
             m_SplitSchemeLambda = MathHelper.Clamp(m_SplitSchemeLambda, 0, 1);
 
-            // Camera.Far / 0.5 is the far-to-near ratio with a near plane of 0.5, so 0.5 * n^k
-            // reaches Camera.Far at k = 1. With Far = 200 and 4 splits, n = 400 and split 1 falls
-            // at 0.5 * 400^0.25, about 2.24.
-            float n = Camera.Far / 0.5f;
+            // n is the far-to-near ratio, so NEAR * n^k reaches Camera.Far at k = 1. With the near
+            // plane at 0.5, Far = 200 and 4 splits, n = 400 and split 1 falls at 0.5 * 400^0.25,
+            // about 2.24.
+            float n = Camera.Far / Camera.NEAR;
 
             for (int s = 0; s < m_NumSplits; s++)
             {
                 float k = s * m_SplitCountDiv;
 
                 // logarithmic split scheme
-                float l = (float)(0.5f * Math.Pow(n, k));
+                float l = (float)(Camera.NEAR * Math.Pow(n, k));
 
                 // uniform split scheme
-                float u = 0.5f + (Camera.Far - 0.5f) * k;
+                float u = Camera.NEAR + (Camera.Far - Camera.NEAR) * k;
 
                 // Lambda blends the two schemes: 1 gives purely logarithmic splits and 0 purely
                 // uniform ones. With Far = 200, 4 splits and lambda 0.5, split 1 is (2.24 + 50.4)
@@ -130,7 +130,7 @@ namespace Bash.Lighting
             // The ends are pinned to exact values so the first split starts at the near plane and
             // the last split ends at the far plane. The loop only fills indices below m_NumSplits,
             // so the last slot is set only here.
-            m_SplitDistances[0] = 0.5f; // = nearplane
+            m_SplitDistances[0] = Camera.NEAR; // = nearplane
             m_SplitDistances[m_NumSplits] = Camera.Far;         // = farplane
         }
 
