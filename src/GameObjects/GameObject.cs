@@ -70,11 +70,11 @@ namespace Bash.GameObjects
                         // in case the game object has more meshes, the diffuse texture is held in different places
                         if( ( !m_RenderShadowMap ) && ( mesh.Tag != null ) && ( mesh.Tag is Dictionary<string, object> ) )
                         {
-                            Dictionary<string, object> testdict = ( Dictionary<string, object> )mesh.Tag;
+                            Dictionary<string, object> tag = ( Dictionary<string, object> )mesh.Tag;
 
                             // Throws if the tag dictionary lacks "DiffuseTexture"; PrepareShader
                             // always adds that key for the meshes it tags.
-                            e.Parameters[ "DiffuseTexture" ].SetValue( ( Texture2D )testdict[ "DiffuseTexture" ] );
+                            e.Parameters[ "DiffuseTexture" ].SetValue( ( Texture2D )tag[ "DiffuseTexture" ] );
 
                             e.Parameters[ "SpecularTexture" ].SetValue( m_SpecularTexture );
                         }

@@ -7,7 +7,6 @@ using Bash.GameObjects;
 using Bash.HeroNS;
 using Bash.Utils;
 using Microsoft.Xna.Framework;
-using Bash.Managers;
 using Bash.Bosses;
 
 namespace Bash.Managers
@@ -23,10 +22,10 @@ namespace Bash.Managers
 
         public static void Draw(GameTime gameTime, bool shadowmap)
         {
-            foreach (var mEnemyGroup in m_EnemyGroups)
+            foreach (var enemyGroup in m_EnemyGroups)
             {
-                mEnemyGroup.EnableShadowMapRendering(shadowmap);
-                mEnemyGroup.Draw(gameTime);
+                enemyGroup.EnableShadowMapRendering(shadowmap);
+                enemyGroup.Draw(gameTime);
             }
 
             foreach (var enemy in m_EnemyGhosts)
@@ -54,7 +53,6 @@ namespace Bash.Managers
 
             Hero player = Main.GetHero();
 
-            // Ghosts ......
             foreach(var enemy in m_EnemyGhosts)
             {
                 // Moves 1/50 of the remaining gap per frame, so ghosts slow as they near the hero.
@@ -68,7 +66,7 @@ namespace Bash.Managers
 
                 if (player.BoundingBox.Intersects(enemy.BoundingBox))
                 {
-                    Bash.Utils.Sound.CollectingItems();
+                    Sound.CollectingItems();
                     // Same rule as for groups: one ghost collected per frame, and later ghosts do
                     // not move this frame.
                     m_EnemyGhosts.Remove(enemy);
