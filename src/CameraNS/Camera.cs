@@ -214,7 +214,7 @@ namespace Bash.CameraNS
 
                 if (dist > maxDist)
                 {
-                    maxDist = (float)dist;
+                    maxDist = dist;
                 }
             }
 

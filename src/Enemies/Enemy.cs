@@ -107,14 +107,14 @@ namespace Bash.Enemies
                 this.m_Active = value;
                 if (!this.m_Active)
                 {
-                    AnimationHelper.RunController(this.Animator, (AnimationController)null);
+                    AnimationHelper.RunController(this.Animator, null);
                 }
                 else
                 {
                     // Random start offsets keep a group of enemies activated together from rolling
                     // in lockstep.
-                    this.m_AnimationMovingForward.ElapsedTime = (long)Enemy.m_Random.Next((int)this.m_AnimationMovingForward.Duration);
-                    this.m_AnimationMovingBackwards.ElapsedTime = (long)Enemy.m_Random.Next((int)this.m_AnimationMovingBackwards.Duration);
+                    this.m_AnimationMovingForward.ElapsedTime = m_Random.Next((int)this.m_AnimationMovingForward.Duration);
+                    this.m_AnimationMovingBackwards.ElapsedTime = m_Random.Next((int)this.m_AnimationMovingBackwards.Duration);
                 }
             }
         }

@@ -4,6 +4,7 @@ using Microsoft.Xna.Framework;
 using Microsoft.Xna.Framework.Graphics;
 using Xclna.Xna.Animation;
 using Bash.Bullets;
+using Bash.GameObjects;
 using Bash.Utils;
 
 namespace Bash.Enemies
@@ -32,17 +33,17 @@ namespace Bash.Enemies
 
             m_BonePoseCollector = new BonePoseCollector(this.Animator, BonePoseModelType.ENEMY_BOMB);
 
-            m_AnimationTakeBomb = new AnimationController(Bash.GameObjects.GameObject.Game, this.Animator.Animations["take_bomb"]);
+            m_AnimationTakeBomb = new AnimationController(GameObject.Game, this.Animator.Animations["take_bomb"]);
             m_AnimationTakeBomb.IsLooping = false;
             m_AnimationTakeBomb.AnimationEnded += new EventHandler(m_AnimationTakeBomb_AnimationEnded);
             m_AnimationTakeBomb.Enabled = false;
 
-            m_AnimationThrowBomb = new AnimationController(Bash.GameObjects.GameObject.Game, this.Animator.Animations["throw_bomb"]);
+            m_AnimationThrowBomb = new AnimationController(GameObject.Game, this.Animator.Animations["throw_bomb"]);
             m_AnimationThrowBomb.IsLooping = false;
             m_AnimationThrowBomb.AnimationEnded += new EventHandler(m_AnimationThrowBomb_AnimationEnded);
             m_AnimationThrowBomb.Enabled = false;
 
-            m_AnimationGoToInitalPose = new AnimationController(Bash.GameObjects.GameObject.Game, this.Animator.Animations["go_to_initial_pose"]);
+            m_AnimationGoToInitalPose = new AnimationController(GameObject.Game, this.Animator.Animations["go_to_initial_pose"]);
             m_AnimationGoToInitalPose.IsLooping = false;
             m_AnimationGoToInitalPose.AnimationEnded += new EventHandler(m_AnimationGoToInitalPose_AnimationEnded);
             m_AnimationGoToInitalPose.Enabled = false;

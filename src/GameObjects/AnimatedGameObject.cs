@@ -120,7 +120,7 @@ namespace Bash.GameObjects
                                 {
                                     Dictionary<string,object> l_Properties = (Dictionary<string,object>) mesh.Tag;
                                     effect.Parameters["DiffuseTexture"].SetValue(
-                                        (Texture)(Texture2D) l_Properties["DiffuseTexture"]);
+                                        (Texture2D) l_Properties["DiffuseTexture"]);
                                     effect.Parameters["SpecularTexture"].SetValue(m_SpecularTexture);
                                 }
                             }
