@@ -30,7 +30,7 @@ namespace Bash.Utils
             // A cancelled selection gives no device, and the defaults stay.
             if (m_Device != null && m_Device.IsConnected)
             {
-                Read("settings.ini");
+                Read(Settings.Filename);
             }
         }
 

@@ -31,7 +31,7 @@ namespace Bash.Utils
             // untouched.
             if (m_Device != null && m_Device.IsConnected)
             {
-                Write("settings.ini");
+                Write(Settings.Filename);
             }
         }
 

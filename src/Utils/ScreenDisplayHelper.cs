@@ -40,9 +40,9 @@ namespace Bash.Utils
                 m_Graphics.PreferredBackBufferHeight = Settings.SCREEN_HEIGHT;
 
                 // Scaling for all GameScreens that don't support a higher resolution than 1024x768
-                Main.SCALE_FACTOR_WIDTH = (float)Settings.SCREEN_WIDTH / 1024;
+                Main.SCALE_FACTOR_WIDTH = Settings.SCREEN_WIDTH / Main.SCALE_BASE_WIDTH;
                 // Example: 1280x1024 gives scale factors 1.25 and 1.333.
-                Main.SCALE_FACTOR_HEIGHT = (float)Settings.SCREEN_HEIGHT / 768;
+                Main.SCALE_FACTOR_HEIGHT = Settings.SCREEN_HEIGHT / Main.SCALE_BASE_HEIGHT;
 
                 // Commits the new back buffer size to the device.
                 m_Graphics.ApplyChanges();
