@@ -101,7 +101,7 @@ namespace Bash
             }
             catch ( NoSuitableGraphicsDeviceException e)
             {
-                MessageBox(new System.IntPtr(0), e.Message, "Error!", 0);
+                MessageBox(IntPtr.Zero, e.Message, "Error!", 0);
                 Quit();
             }
         }

@@ -217,7 +217,7 @@ namespace Bash.GameScreens
             // brightness. Reordering or inserting a button must renumber every ActionIndices
             // entry.
             tmpButton = new OptionScreenButton(
-                (Texture2D)m_SpriteSheet.Texture,
+                m_SpriteSheet.Texture,
                 m_NormalRect,
                 m_HugeHoverRect,
                 GAMESCREENTYPE.NONE,
@@ -240,7 +240,7 @@ namespace Bash.GameScreens
             m_Buttons.Add(tmpButton);
 
             tmpButton = new OptionScreenButton(
-                (Texture2D)m_SpriteSheet.Texture,
+                m_SpriteSheet.Texture,
                 m_NormalRect,
                 m_HugeHoverRect,
                 GAMESCREENTYPE.NONE,
@@ -261,7 +261,7 @@ namespace Bash.GameScreens
             m_Buttons.Add(tmpButton);
 
             tmpButton = new OptionScreenButton(
-                (Texture2D)m_SpriteSheet.Texture,
+                m_SpriteSheet.Texture,
                 m_NormalRect,
                 m_HugeHoverRect,
                 GAMESCREENTYPE.NONE,
@@ -281,7 +281,7 @@ namespace Bash.GameScreens
             m_Buttons.Add(tmpButton);
 
             tmpButton = new OptionScreenButton(
-                (Texture2D)m_SpriteSheet.Texture,
+                m_SpriteSheet.Texture,
                 m_NormalRect,
                 m_HugeHoverRect,
                 GAMESCREENTYPE.NONE,
@@ -302,7 +302,7 @@ namespace Bash.GameScreens
             m_Buttons.Add(tmpButton);
 
             tmpButton = new OptionScreenButton(
-                (Texture2D)m_SpriteSheet.Texture,
+                m_SpriteSheet.Texture,
                 m_NormalRect,
                 m_HugeHoverRect,
                 GAMESCREENTYPE.NONE,
@@ -322,7 +322,7 @@ namespace Bash.GameScreens
             m_Buttons.Add(tmpButton);
 
             tmpButton = new OptionScreenButton(
-                (Texture2D)m_SpriteSheet.Texture,
+                m_SpriteSheet.Texture,
                 m_NormalRect,
                 m_HugeHoverRect,
                 GAMESCREENTYPE.NONE,
@@ -344,7 +344,7 @@ namespace Bash.GameScreens
             m_Buttons.Add(tmpButton);
 
             tmpButton = new OptionScreenButton(
-                (Texture2D)m_SpriteSheet.Texture,
+                m_SpriteSheet.Texture,
                 m_NormalRect,
                 m_SmallHoverRect,
                 GAMESCREENTYPE.NONE,
@@ -373,7 +373,7 @@ namespace Bash.GameScreens
             #region Buttons Right
 
             tmpButton = new OptionScreenButton(
-                (Texture2D)m_SpriteSheet.Texture,
+                m_SpriteSheet.Texture,
                 m_NormalRect,
                 m_SmallHoverRect,
                 GAMESCREENTYPE.NONE,
@@ -397,7 +397,7 @@ namespace Bash.GameScreens
             m_Buttons.Add(tmpButton);
 
             tmpButton = new OptionScreenButton(
-                (Texture2D)m_SpriteSheet.Texture,
+                m_SpriteSheet.Texture,
                 m_NormalRect,
                 m_SmallHoverRect,
                 GAMESCREENTYPE.NONE,
@@ -418,7 +418,7 @@ namespace Bash.GameScreens
             m_Buttons.Add(tmpButton);
 
             tmpButton = new OptionScreenButton(
-                (Texture2D)m_SpriteSheet.Texture,
+                m_SpriteSheet.Texture,
                 m_NormalRect,
                 m_SmallHoverRect,
                 GAMESCREENTYPE.NONE,
@@ -446,7 +446,7 @@ namespace Bash.GameScreens
             m_Buttons.Add(tmpButton);
 
             tmpButton = new OptionScreenButton(
-                (Texture2D)m_SpriteSheet.Texture,
+                m_SpriteSheet.Texture,
                 m_NormalRect,
                 m_SmallHoverRect,
                 GAMESCREENTYPE.NONE,
@@ -467,7 +467,7 @@ namespace Bash.GameScreens
             m_Buttons.Add(tmpButton);
 
             tmpButton = new OptionScreenButton(
-                (Texture2D)m_SpriteSheet.Texture,
+                m_SpriteSheet.Texture,
                 m_NormalRect,
                 m_SmallHoverRect,
                 GAMESCREENTYPE.NONE,

@@ -50,7 +50,7 @@ namespace Bash.GameScreens
         /// option, and SetupButtons reads m_SpriteSheet, so the sprite sheet has to be loaded
         /// first.
         /// </summary>
-        public override void LoadContent(ContentManager content, GraphicsDevice graphicsDevice, Microsoft.Xna.Framework.Graphics.Effect shader, GAMESCREENTYPE quitScreenType)
+        public override void LoadContent(ContentManager content, GraphicsDevice graphicsDevice, Effect shader, GAMESCREENTYPE quitScreenType)
         { 
             this.m_GraphicsDevice = graphicsDevice;
             m_OptionsMenuTexture = content.Load<Texture2D>("Screens/menu-options-xbox");
@@ -136,7 +136,7 @@ namespace Bash.GameScreens
             const int VALUE_OFFSET2 = -150;
 
             //Invert Y Axis
-            button = new OptionScreenButton((Texture2D)m_SpriteSheet.Texture, m_NormalRect, m_SmallHoverRect, GAMESCREENTYPE.NONE, (int)((LABELS_LEFT - VALUE_OFFSET2) * Main.SCALE_FACTOR_WIDTH - 20 * Main.SCALE_FACTOR_WIDTH), (int)(572 * Main.SCALE_FACTOR_HEIGHT), m_Font16, 0.7f);
+            button = new OptionScreenButton(m_SpriteSheet.Texture, m_NormalRect, m_SmallHoverRect, GAMESCREENTYPE.NONE, (int)((LABELS_LEFT - VALUE_OFFSET2) * Main.SCALE_FACTOR_WIDTH - 20 * Main.SCALE_FACTOR_WIDTH), (int)(572 * Main.SCALE_FACTOR_HEIGHT), m_Font16, 0.7f);
             button.SetTextPosition(new Vector2((LABELS_LEFT + VALUE_OFFSET)* Main.SCALE_FACTOR_WIDTH - 28 * Main.SCALE_FACTOR_WIDTH, 580 * Main.SCALE_FACTOR_HEIGHT));
             button.ActiveColor = m_Yellow;
             button.NormalColor = m_Blue;
@@ -151,7 +151,7 @@ namespace Bash.GameScreens
             m_Buttons.Add(button);
 
             //Invert X Axis
-            button = new OptionScreenButton((Texture2D)m_SpriteSheet.Texture, m_NormalRect, m_SmallHoverRect, GAMESCREENTYPE.NONE, (int)((m_GraphicsDevice.Viewport.Width / 2) - (25 * Main.SCALE_FACTOR_WIDTH)), (int)(572 * Main.SCALE_FACTOR_HEIGHT), m_Font16, 0.7f);
+            button = new OptionScreenButton(m_SpriteSheet.Texture, m_NormalRect, m_SmallHoverRect, GAMESCREENTYPE.NONE, (int)((m_GraphicsDevice.Viewport.Width / 2) - (25 * Main.SCALE_FACTOR_WIDTH)), (int)(572 * Main.SCALE_FACTOR_HEIGHT), m_Font16, 0.7f);
             button.SetTextPosition(new Vector2((m_GraphicsDevice.Viewport.Width / 2) + 5 * Main.SCALE_FACTOR_WIDTH, 580 * Main.SCALE_FACTOR_HEIGHT));
             button.ActiveColor = m_Yellow;
             button.NormalColor = m_Blue;
@@ -164,7 +164,7 @@ namespace Bash.GameScreens
             m_Buttons.Add(button);
 
             //Brightness
-            button = new OptionScreenButton((Texture2D)m_SpriteSheet.Texture, m_NormalRect, m_SmallHoverRect, GAMESCREENTYPE.NONE, (int)((LABELS_RIGHT - VALUE_OFFSET2 - 40) * Main.SCALE_FACTOR_WIDTH), (int)(572 * Main.SCALE_FACTOR_HEIGHT), m_Font16, 0.7f);
+            button = new OptionScreenButton(m_SpriteSheet.Texture, m_NormalRect, m_SmallHoverRect, GAMESCREENTYPE.NONE, (int)((LABELS_RIGHT - VALUE_OFFSET2 - 40) * Main.SCALE_FACTOR_WIDTH), (int)(572 * Main.SCALE_FACTOR_HEIGHT), m_Font16, 0.7f);
             button.SetTextPosition(new Vector2((LABELS_RIGHT + VALUE_OFFSET - 30) * Main.SCALE_FACTOR_WIDTH, 580 * Main.SCALE_FACTOR_HEIGHT));
             button.ActionIndices.Left = 1;
             button.ActionIndices.Right = 0;
@@ -267,7 +267,7 @@ namespace Bash.GameScreens
             //Down
             if (!m_ButtonActivated)
             {
-                if (kbState.IsKeyDown(Keys.Down) && Bash.Managers.GameScreenManager.PREVIOUS_KEYBOARD_STATE.IsKeyUp(Keys.Down))
+                if (kbState.IsKeyDown(Keys.Down) && GameScreenManager.PREVIOUS_KEYBOARD_STATE.IsKeyUp(Keys.Down))
                 {
                     if (m_Buttons[m_CurrentActiveItem].ActionIndices.Down != -1)
                     {
@@ -277,7 +277,7 @@ namespace Bash.GameScreens
                 }
 
                 //Up
-                if (kbState.IsKeyDown(Keys.Up) && Bash.Managers.GameScreenManager.PREVIOUS_KEYBOARD_STATE.IsKeyUp(Keys.Up))
+                if (kbState.IsKeyDown(Keys.Up) && GameScreenManager.PREVIOUS_KEYBOARD_STATE.IsKeyUp(Keys.Up))
                 {
                     if (m_Buttons[m_CurrentActiveItem].ActionIndices.Up != -1)
                     {
@@ -287,7 +287,7 @@ namespace Bash.GameScreens
                 }
 
                 //Right
-                if (kbState.IsKeyDown(Keys.Right) && Bash.Managers.GameScreenManager.PREVIOUS_KEYBOARD_STATE.IsKeyUp(Keys.Right))
+                if (kbState.IsKeyDown(Keys.Right) && GameScreenManager.PREVIOUS_KEYBOARD_STATE.IsKeyUp(Keys.Right))
                 {
                     if (m_Buttons[m_CurrentActiveItem].ActionIndices.Right != -1)
                     {
@@ -297,7 +297,7 @@ namespace Bash.GameScreens
                 }
 
                 //Left
-                if (kbState.IsKeyDown(Keys.Left) && Bash.Managers.GameScreenManager.PREVIOUS_KEYBOARD_STATE.IsKeyUp(Keys.Left))
+                if (kbState.IsKeyDown(Keys.Left) && GameScreenManager.PREVIOUS_KEYBOARD_STATE.IsKeyUp(Keys.Left))
                 {
                     if (m_Buttons[m_CurrentActiveItem].ActionIndices.Left != -1)
                     {
@@ -324,7 +324,7 @@ namespace Bash.GameScreens
                 }
 
                 //Quit
-                if (kbState.IsKeyDown(Keys.Escape) == true && Bash.Managers.GameScreenManager.PREVIOUS_KEYBOARD_STATE.IsKeyUp(Keys.Escape))
+                if (kbState.IsKeyDown(Keys.Escape) == true && GameScreenManager.PREVIOUS_KEYBOARD_STATE.IsKeyUp(Keys.Escape))
                 {
                     GameScreenManager.ShowScreen(GetQuitScreen());
                     // Storing the current state here stops the same Escape press from being seen
@@ -339,12 +339,12 @@ namespace Bash.GameScreens
 
                 if (!m_Buttons[m_CurrentActiveItem].IsKeyButton)
                 {
-                    if (kbState.IsKeyDown(Keys.Right) && Bash.Managers.GameScreenManager.PREVIOUS_KEYBOARD_STATE.IsKeyUp(Keys.Right))
+                    if (kbState.IsKeyDown(Keys.Right) && GameScreenManager.PREVIOUS_KEYBOARD_STATE.IsKeyUp(Keys.Right))
                     {
                         m_Buttons[m_CurrentActiveItem].ShowNextOption();
                     }
 
-                    if (kbState.IsKeyDown(Keys.Left) && Bash.Managers.GameScreenManager.PREVIOUS_KEYBOARD_STATE.IsKeyUp(Keys.Left))
+                    if (kbState.IsKeyDown(Keys.Left) && GameScreenManager.PREVIOUS_KEYBOARD_STATE.IsKeyUp(Keys.Left))
                     {
                         m_Buttons[m_CurrentActiveItem].ShowPreviousOption();
                     }
@@ -352,7 +352,7 @@ namespace Bash.GameScreens
 
                 // Escape in edit mode discards the change: the button goes back to its initial
                 // value, and m_ActivatedButton is left as it is.
-                if (kbState.IsKeyDown(Keys.Escape) && Bash.Managers.GameScreenManager.PREVIOUS_KEYBOARD_STATE.IsKeyUp(Keys.Escape) && m_ButtonActivated == true)
+                if (kbState.IsKeyDown(Keys.Escape) && GameScreenManager.PREVIOUS_KEYBOARD_STATE.IsKeyUp(Keys.Escape) && m_ButtonActivated == true)
                 {
                     m_Buttons[m_CurrentActiveItem].Activated = false;
                     m_Buttons[m_CurrentActiveItem].Update(gameTime);
@@ -363,10 +363,10 @@ namespace Bash.GameScreens
 
             // This path is only taken by key-binding buttons. IsKeyButton is false for all three
             // buttons here, so input always falls through to the Enter toggle below.
-            if (m_ButtonActivated && kbState != Bash.Managers.GameScreenManager.PREVIOUS_KEYBOARD_STATE && m_Buttons[m_CurrentActiveItem].IsKeyButton)
+            if (m_ButtonActivated && kbState != GameScreenManager.PREVIOUS_KEYBOARD_STATE && m_Buttons[m_CurrentActiveItem].IsKeyButton)
             {
                 //Dead of the Back to go back to options.
-                if (kbState.IsKeyDown(Keys.Escape) && Bash.Managers.GameScreenManager.PREVIOUS_KEYBOARD_STATE.IsKeyUp(Keys.Escape))
+                if (kbState.IsKeyDown(Keys.Escape) && GameScreenManager.PREVIOUS_KEYBOARD_STATE.IsKeyUp(Keys.Escape))
                 {
                     m_Buttons[m_CurrentActiveItem].Activated = false;
                     m_Buttons[m_CurrentActiveItem].Update(gameTime);
@@ -379,7 +379,7 @@ namespace Bash.GameScreens
                 // Enter switches modes. Turning edit mode on records the button so it gets applied
                 // later. Turning it off leaves m_ActivatedButton set, and the navigation branch
                 // applies it on the next frame.
-                if (kbState.IsKeyDown(Keys.Enter) && Bash.Managers.GameScreenManager.PREVIOUS_KEYBOARD_STATE.IsKeyUp(Keys.Enter))
+                if (kbState.IsKeyDown(Keys.Enter) && GameScreenManager.PREVIOUS_KEYBOARD_STATE.IsKeyUp(Keys.Enter))
                 {
                     m_ButtonActivated = !m_ButtonActivated;
 
@@ -406,8 +406,8 @@ namespace Bash.GameScreens
             {
                 // A stick press counts only when it crosses the 0.5 threshold, compared against
                 // the previous frame, so holding the stick moves focus by just one step.
-                if (padState.IsButtonDown(Buttons.DPadDown) && Bash.Managers.GameScreenManager.PREVIOUS_GAMEPAD_STATE.IsButtonUp(Buttons.DPadDown) ||
-                    padState.ThumbSticks.Left.Y < -0.5 && Bash.Managers.GameScreenManager.PREVIOUS_GAMEPAD_STATE.ThumbSticks.Left.Y > -0.5)
+                if (padState.IsButtonDown(Buttons.DPadDown) && GameScreenManager.PREVIOUS_GAMEPAD_STATE.IsButtonUp(Buttons.DPadDown) ||
+                    padState.ThumbSticks.Left.Y < -0.5 && GameScreenManager.PREVIOUS_GAMEPAD_STATE.ThumbSticks.Left.Y > -0.5)
                 {
                     if (m_Buttons[m_CurrentActiveItem].ActionIndices.Down != -1)
                     {
@@ -417,8 +417,8 @@ namespace Bash.GameScreens
                 }
 
                 //Up
-                if (padState.IsButtonDown(Buttons.DPadUp) && Bash.Managers.GameScreenManager.PREVIOUS_GAMEPAD_STATE.IsButtonUp(Buttons.DPadUp) ||
-                    padState.ThumbSticks.Left.Y > 0.5 && Bash.Managers.GameScreenManager.PREVIOUS_GAMEPAD_STATE.ThumbSticks.Left.Y < 0.5)
+                if (padState.IsButtonDown(Buttons.DPadUp) && GameScreenManager.PREVIOUS_GAMEPAD_STATE.IsButtonUp(Buttons.DPadUp) ||
+                    padState.ThumbSticks.Left.Y > 0.5 && GameScreenManager.PREVIOUS_GAMEPAD_STATE.ThumbSticks.Left.Y < 0.5)
                 {
                     if (m_Buttons[m_CurrentActiveItem].ActionIndices.Up != -1)
                     {
@@ -428,8 +428,8 @@ namespace Bash.GameScreens
                 }
 
                 //Right
-                if (padState.IsButtonDown(Buttons.DPadRight) && Bash.Managers.GameScreenManager.PREVIOUS_GAMEPAD_STATE.IsButtonUp(Buttons.DPadRight) ||
-                    padState.ThumbSticks.Left.X > 0.5 && Bash.Managers.GameScreenManager.PREVIOUS_GAMEPAD_STATE.ThumbSticks.Left.X < 0.5)
+                if (padState.IsButtonDown(Buttons.DPadRight) && GameScreenManager.PREVIOUS_GAMEPAD_STATE.IsButtonUp(Buttons.DPadRight) ||
+                    padState.ThumbSticks.Left.X > 0.5 && GameScreenManager.PREVIOUS_GAMEPAD_STATE.ThumbSticks.Left.X < 0.5)
                 {
                     if (m_Buttons[m_CurrentActiveItem].ActionIndices.Right != -1)
                     {
@@ -439,8 +439,8 @@ namespace Bash.GameScreens
                 }
 
                 //Left
-                if (padState.IsButtonDown(Buttons.DPadLeft) && Bash.Managers.GameScreenManager.PREVIOUS_GAMEPAD_STATE.IsButtonUp(Buttons.DPadLeft) ||
-                    padState.ThumbSticks.Left.X < -0.5 && Bash.Managers.GameScreenManager.PREVIOUS_GAMEPAD_STATE.ThumbSticks.Left.X > -0.5)
+                if (padState.IsButtonDown(Buttons.DPadLeft) && GameScreenManager.PREVIOUS_GAMEPAD_STATE.IsButtonUp(Buttons.DPadLeft) ||
+                    padState.ThumbSticks.Left.X < -0.5 && GameScreenManager.PREVIOUS_GAMEPAD_STATE.ThumbSticks.Left.X > -0.5)
                 {
                     if (m_Buttons[m_CurrentActiveItem].ActionIndices.Left != -1)
                     {
@@ -465,7 +465,7 @@ namespace Bash.GameScreens
                 }
 
                 //Quit
-                if (padState.IsButtonDown(Buttons.B) && Bash.Managers.GameScreenManager.PREVIOUS_GAMEPAD_STATE.IsButtonUp(Buttons.B))
+                if (padState.IsButtonDown(Buttons.B) && GameScreenManager.PREVIOUS_GAMEPAD_STATE.IsButtonUp(Buttons.B))
                 {
                     GameScreenManager.ShowScreen(GetQuitScreen());
                     // Storing the current state here stops the same B press from reaching the next
@@ -480,20 +480,20 @@ namespace Bash.GameScreens
 
                 if (!m_Buttons[m_CurrentActiveItem].IsKeyButton)
                 {
-                    if (padState.IsButtonDown(Buttons.DPadRight) && Bash.Managers.GameScreenManager.PREVIOUS_GAMEPAD_STATE.IsButtonUp(Buttons.DPadRight) ||
-                        padState.ThumbSticks.Left.X > 0.5 && Bash.Managers.GameScreenManager.PREVIOUS_GAMEPAD_STATE.ThumbSticks.Left.X < 0.5)
+                    if (padState.IsButtonDown(Buttons.DPadRight) && GameScreenManager.PREVIOUS_GAMEPAD_STATE.IsButtonUp(Buttons.DPadRight) ||
+                        padState.ThumbSticks.Left.X > 0.5 && GameScreenManager.PREVIOUS_GAMEPAD_STATE.ThumbSticks.Left.X < 0.5)
                     {
                         m_Buttons[m_CurrentActiveItem].ShowNextOption();
                     }
 
-                    if (padState.IsButtonDown(Buttons.DPadLeft) && Bash.Managers.GameScreenManager.PREVIOUS_GAMEPAD_STATE.IsButtonUp(Buttons.DPadLeft) ||
-                        padState.ThumbSticks.Left.X < -0.5 && Bash.Managers.GameScreenManager.PREVIOUS_GAMEPAD_STATE.ThumbSticks.Left.X > -0.5)
+                    if (padState.IsButtonDown(Buttons.DPadLeft) && GameScreenManager.PREVIOUS_GAMEPAD_STATE.IsButtonUp(Buttons.DPadLeft) ||
+                        padState.ThumbSticks.Left.X < -0.5 && GameScreenManager.PREVIOUS_GAMEPAD_STATE.ThumbSticks.Left.X > -0.5)
                     {
                         m_Buttons[m_CurrentActiveItem].ShowPreviousOption();
                     }
                 }
 
-                if (padState.IsButtonDown(Buttons.B) && Bash.Managers.GameScreenManager.PREVIOUS_GAMEPAD_STATE.IsButtonUp(Buttons.B) && m_ButtonActivated == true)
+                if (padState.IsButtonDown(Buttons.B) && GameScreenManager.PREVIOUS_GAMEPAD_STATE.IsButtonUp(Buttons.B) && m_ButtonActivated == true)
                 {
                     m_Buttons[m_CurrentActiveItem].Activated = false;
                     m_Buttons[m_CurrentActiveItem].Update(gameTime);
@@ -501,14 +501,14 @@ namespace Bash.GameScreens
                     m_ButtonActivated = !m_ButtonActivated;
                     // Updating the previous state here keeps this B press from also triggering
                     // Quit on the next frame.
-                    Bash.Managers.GameScreenManager.PREVIOUS_GAMEPAD_STATE = padState; 
+                    GameScreenManager.PREVIOUS_GAMEPAD_STATE = padState; 
                 }
             }
 
-            if (m_ButtonActivated && padState != Bash.Managers.GameScreenManager.PREVIOUS_GAMEPAD_STATE && m_Buttons[m_CurrentActiveItem].IsKeyButton)
+            if (m_ButtonActivated && padState != GameScreenManager.PREVIOUS_GAMEPAD_STATE && m_Buttons[m_CurrentActiveItem].IsKeyButton)
             {
                 //Dead of the Back to go back to options.
-                if (padState.IsButtonDown(Buttons.B) && Bash.Managers.GameScreenManager.PREVIOUS_GAMEPAD_STATE.IsButtonUp(Buttons.B))
+                if (padState.IsButtonDown(Buttons.B) && GameScreenManager.PREVIOUS_GAMEPAD_STATE.IsButtonUp(Buttons.B))
                 {
                     m_Buttons[m_CurrentActiveItem].Activated = false;
                     m_Buttons[m_CurrentActiveItem].Update(gameTime);
@@ -519,7 +519,7 @@ namespace Bash.GameScreens
             else
             {
                 // The A button does the same job on the gamepad as Enter does on the keyboard.
-                if (padState.IsButtonDown(Buttons.A) && Bash.Managers.GameScreenManager.PREVIOUS_GAMEPAD_STATE.IsButtonUp(Buttons.A) )
+                if (padState.IsButtonDown(Buttons.A) && GameScreenManager.PREVIOUS_GAMEPAD_STATE.IsButtonUp(Buttons.A) )
                 {
                     m_ButtonActivated = !m_ButtonActivated;
                     
