@@ -108,28 +108,28 @@ namespace Bash.HeroNS
                     case WeaponType.FROSTER:
                         weaponPath = "Models/Weapons/froster";
                         m_CurrentAmmo = WeaponAmmo.FrosterAmmo;
-                        m_MaxCurrentAmmo = 300;
+                        m_MaxCurrentAmmo = WeaponAmmo.MaxFrosterAmmo;
                         break;
                     case WeaponType.INFLAMINATOR:
                         weaponPath = "Models/Weapons/flaminator";
                         m_CurrentAmmo = WeaponAmmo.InflaminatorAmmo;
-                        m_MaxCurrentAmmo = 300;
+                        m_MaxCurrentAmmo = WeaponAmmo.MaxInflaminatorAmmo;
                         break;
                     case WeaponType.BIOBUBBLER:
                         weaponPath = "Models/Weapons/biobubbler";
                         m_CurrentAmmo = WeaponAmmo.BioBubblerAmmo;
-                        m_MaxCurrentAmmo = 200;
+                        m_MaxCurrentAmmo = WeaponAmmo.MaxBioBubblerAmmo;
                         break;
                     case WeaponType.PULSATOR:
                         weaponPath = "Models/Weapons/pulsator";
                         m_CurrentAmmo = WeaponAmmo.PulsatorAmmo;
-                        m_MaxCurrentAmmo = 500;
+                        m_MaxCurrentAmmo = WeaponAmmo.MaxPulsatorAmmo;
                         break;
                     // NONE shows the ghost model but shares the pulsator's ammo count and limit.
                     case WeaponType.NONE:
                         weaponPath = "Models/Weapons/ghost";
                         m_CurrentAmmo = WeaponAmmo.PulsatorAmmo;
-                        m_MaxCurrentAmmo = 500;
+                        m_MaxCurrentAmmo = WeaponAmmo.MaxPulsatorAmmo;
                         break;
                 }
 
@@ -304,9 +304,9 @@ namespace Bash.HeroNS
         /// Returns the stored ammo count from WeaponAmmo, not the fixed limits set in the
         /// WeaponType setter; NONE and unknown types give -1.
         /// </summary>
-        public static int GetMaxAmmo(WeaponType weaponTYpe)
+        public static int GetMaxAmmo(WeaponType weaponType)
         {
-            switch (weaponTYpe)
+            switch (weaponType)
             {
                 case WeaponType.BIOBUBBLER:
                     return WeaponAmmo.BioBubblerAmmo;

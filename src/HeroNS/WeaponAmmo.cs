@@ -5,7 +5,7 @@ namespace Bash.HeroNS
         /// <summary>
         /// Upper limits per weapon; the static counts below are the current stock.
         /// </summary>
-        public const int MaxBioBullerAmmo = 200;
+        public const int MaxBioBubblerAmmo = 200;
         public const int MaxFrosterAmmo = 300;
         public const int MaxInflaminatorAmmo = 300;
         public const int MaxPulsatorAmmo = 500;
@@ -16,13 +16,13 @@ namespace Bash.HeroNS
         public static int PulsatorAmmo = 200;
 
         /// <summary>
-        /// Refills every weapon to its maximum, Froster and Inflaminator by literal 300.
+        /// Refills every weapon to its maximum.
         /// </summary>
         public static void Reset()
         {
-            BioBubblerAmmo = MaxBioBullerAmmo;
-            FrosterAmmo = 300;
-            InflaminatorAmmo = 300;
+            BioBubblerAmmo = MaxBioBubblerAmmo;
+            FrosterAmmo = MaxFrosterAmmo;
+            InflaminatorAmmo = MaxInflaminatorAmmo;
             PulsatorAmmo = MaxPulsatorAmmo;
 
             Weapon.CurrentAmmo = Weapon.MaxCurrentAmmo;
