@@ -10,7 +10,6 @@ using Bash.Managers;
 using Bash.Enemies;
 using Bash.HUDNS;
 using Bash.HeroNS;
-using Bash.Levels;
 
 namespace Bash.Levels
 {
