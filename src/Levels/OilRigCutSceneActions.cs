@@ -360,7 +360,7 @@ namespace Bash.Levels
 
             Main.GetHero().Position = new Vector3(209.795f, 15.776f, -320.792f);
 
-            Camera.SetRotation(-0.2f, Main.GetHero().Rotation.Y);
+            Camera.SetRotation(Camera.DEFAULT_X_ROTATION, Main.GetHero().Rotation.Y);
 
             m_OilRig.m_KraanSchakelaar.Animator.Enabled = false;
 
@@ -453,13 +453,13 @@ namespace Bash.Levels
             hero.Update(gameTime);
 
             Camera.SetLookat(hero.Position);
-            Camera.SetRotation(-0.2f, hero.Rotation.Y);
+            Camera.SetRotation(Camera.DEFAULT_X_ROTATION, hero.Rotation.Y);
             Camera.LinearSpeed = 0.5f;
             Camera.Update(gameTime);
 
-            // The step waits until the borders, which are opening again at 1.5, are down to 80
-            // pixels.
-            if (m_OilRig.BlackBordersHeight <= 80)
+            // The step waits until the borders, which are opening again at 1.5, are down to
+            // MAX_HEIGHT_BLACK_BORDERS.
+            if (m_OilRig.BlackBordersHeight <= Level.MAX_HEIGHT_BLACK_BORDERS)
                 return true;
 
             return false;
