@@ -368,7 +368,7 @@ namespace Bash
 
                 Camera.SetPosition(Level.LastSavePosition);
                 Camera.SetLookat(Level.LastSavePosition);
-                Camera.SetRotation(-0.2f, m_Hero.Rotation.Y);
+                Camera.SetRotation(Camera.DEFAULT_X_ROTATION, m_Hero.Rotation.Y);
                 Camera.Position = Level.LastSavePosition;
                 Camera.Lookat = Level.LastSavePosition;
                 m_CurrentLevel.ResetFromDying();
@@ -394,7 +394,7 @@ namespace Bash
             Camera.SetLookat(new Vector3(0, 0, 0));
             Camera.Position = new Vector3(0, 3f, 5f);
             Camera.Lookat = new Vector3(0, 0, 0);
-            Camera.SetRotation(-0.2f, 0f);
+            Camera.SetRotation(Camera.DEFAULT_X_ROTATION, 0f);
 
             m_CurrentLevel.Reset();
 
@@ -605,7 +605,7 @@ namespace Bash
             //Resets the camera to being behind the character
             if (state.IsButtonDown(Buttons.RightStick) && m_PreviousGamePadState.IsButtonUp(Buttons.RightStick))
             {
-                Camera.SetRotation(-0.2f, m_Hero.Rotation.Y);
+                Camera.SetRotation(Camera.DEFAULT_X_ROTATION, m_Hero.Rotation.Y);
             }
 
             // The left trigger or A jumps once per press; the trigger counts as pressed from any
