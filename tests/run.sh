@@ -4,7 +4,7 @@
 set -u
 cd "$(dirname "$0")/.."
 if [ -z "${DISPLAY:-}" ]; then
-    exec xvfb-run -a bash "$0" "$@"
+    exec xvfb-run -a -s "-screen 0 1280x1024x24 -noreset" bash "$0" "$@"
 fi
 projects="tests/Blip.Tests/Blip.Tests.vbproj tests/Game.Tests/Game.Tests.csproj"
 for p in $projects; do
